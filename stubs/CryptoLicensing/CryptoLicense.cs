@@ -146,7 +146,7 @@ namespace LogicNP.CryptoLicensing
         public void Remove()
         {
             File.Delete(StoreFile);
-            LicenseCode = null;
+            LicenseCode = string.Empty;
         }
 
         /// <summary>Clears the cached status so that the next read evaluates the code again.</summary>
