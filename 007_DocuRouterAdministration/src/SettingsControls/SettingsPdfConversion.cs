@@ -55,7 +55,7 @@ namespace DocuRouter.Administration.SettingsControls
             {
                 checkExportWithAnnotations.DataBindings.Add("Checked", CurrentConfiguration, "AddAnnotations");
                 checkExportAppendixWithAnnotations.DataBindings.Add("Checked", CurrentConfiguration, "AddAnnotationsToAppendix");
-                comboFileIncrementation.DataBindings.Add("SelectedValue", CurrentConfiguration, "UnconvertibleFileIncrementation");
+                comboFileIncrementation.DataBindings.Add("SelectedValue", CurrentConfiguration, "AttachmentFileIncrementation");
 
                 _isBound = true;
             }

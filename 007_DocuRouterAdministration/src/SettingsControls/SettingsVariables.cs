@@ -54,6 +54,7 @@ namespace DocuRouter.Administration.SettingsControls
                                                                                                                             40)),
                                                                                               gridVariables_MouseClick));
                                };
+            _timerLoad.Start();
         }
 
         #endregion ctor
