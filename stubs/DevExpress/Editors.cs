@@ -405,9 +405,9 @@ namespace DevExpress.XtraEditors
                     box.Controls.Add(new PictureBox { Image = image.ToBitmap(), Bounds = new Rectangle(12, 12, 32, 32) });
                     left = 56;
                 }
-                Label label = new Label { AutoSize = true, MaximumSize = new Size(420, 0), Location = new Point(left, 14), Text = text };
-                box.Controls.Add(label);
-                Size textSize = label.GetPreferredSize(new Size(420, 0));
+                Size textSize = TextRenderer.MeasureText(text, box.Font, new Size(420, int.MaxValue), TextFormatFlags.WordBreak);
+                textSize.Width += 8;
+                box.Controls.Add(new Label { Location = new Point(left, 14), Size = textSize, Text = text });
                 int top = Math.Max(44, 14 + textSize.Height) + 12;
                 int width = Math.Max(left + textSize.Width + 12, results.Length * 81 + 12);
                 for (int i = 0; i < results.Length; i++)

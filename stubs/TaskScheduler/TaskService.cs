@@ -62,10 +62,7 @@ namespace Microsoft.Win32.TaskScheduler
     /// </summary>
     public sealed class TaskService : IDisposable
     {
-        /// <summary>
-        /// The environment variable naming the store's folder.
-        /// </summary>
-        public const string RootVariable = "TASKSCHEDULER_STANDIN_ROOT";
+        private const string RootVariable = "TASKSCHEDULER_STANDIN_ROOT";
 
         /// <summary>
         /// Opens the store, creating its folder when missing.
