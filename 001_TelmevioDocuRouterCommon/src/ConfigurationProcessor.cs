@@ -5,6 +5,8 @@ using System.Linq;
 using System.Reflection;
 using Telmevio.Common;
 using Telmevio.Configuration;
+using Telmevio.Database;
+using SettingTypes = Telmevio.Configuration.SettingTypes;
 using Telmevio.Docuware;
 using Telmevio.Docuware.PlatformServices;
 using Telmevio.Imaging;
@@ -165,12 +167,12 @@ namespace Telmevio.DocuRouter.Common
 
                 foreach (var document in documents)
                 {
-                    if ((configuration.IsTestmode && configuration.TestmodeLimit > 0 && counter++ > configuration.TestmodeLimit))
+                    if ((configuration.IsTestmode && configuration.TestmodeLimit > 0 && ++counter > configuration.TestmodeLimit))
                     {
                         break;
                     }
 
-                    if (!configuration.IsTestmode && configuration.SendLimit > 0 && counter++ > configuration.SendLimit)
+                    if (!configuration.IsTestmode && configuration.SendLimit > 0 && ++counter > configuration.SendLimit)
                     {
                         _Log.Info(string.Format("SendLimit of {0} reached.", configuration.SendLimit));
                         break;
@@ -340,7 +342,7 @@ namespace Telmevio.DocuRouter.Common
                                     _Log.Debug("Exporting document to " + attachmentResultPath);
                                     var resultDocument = _dms.ExportDocumentWithAnnotations(fileCabinet, attachmentDocument.DocumentId, configuration.AddAnnotationsToAppendix);
 
-                                    if (configuration.ProtectPdfFiles)
+                                    if (configuration.ProtectPdfFiles && !configuration.MergeAttachments)
                                     {
                                         Imaging.Converter.ProtectPdfFile(resultDocument, ReplacePlaceholders(configuration.PasswordForPdfFiles, this._variables, false));
                                     }
