@@ -6,7 +6,7 @@ set -u
 cd "$(dirname "$0")/.."
 
 PACKAGES="mono-complete xvfb xauth mariadb-server unixodbc odbc-mariadb poppler-utils tesseract-ocr tesseract-ocr-eng
-tesseract-ocr-deu imagemagick python3-aiosmtpd fonts-dejavu-core"
+tesseract-ocr-deu imagemagick python3-aiosmtpd fonts-dejavu-core xdotool"
 MISSING=$(for p in $PACKAGES; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
 if [ -n "$MISSING" ]; then
     echo "Installing:" $MISSING
