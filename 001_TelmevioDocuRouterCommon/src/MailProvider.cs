@@ -136,6 +136,7 @@ namespace Telmevio.DocuRouter.Common
                     var attachment = new Attachment(file.Path);
                     var contentDisposition = attachment.ContentDisposition;
                     contentDisposition.FileName = file.AliasName;
+                    attachment.Name = file.AliasName; // Mono writes the file name from Name
                     msg.Attachments.Add(attachment);
                 }
             }
