@@ -160,8 +160,6 @@ namespace Vintasoft.Imaging.Codecs.Encoders
         {
             using (var document = new PdfSharp.Pdf.PdfDocument())
             {
-                if (Settings.PdfACompatible)
-                    document.SetPdfA();
                 foreach (var image in images.ToList())
                 {
                     ImageSaving?.Invoke(this, new ImageSavingEventArgs(image));
@@ -178,6 +176,9 @@ namespace Vintasoft.Imaging.Codecs.Encoders
                     if (bitonal && (Settings.Compression & PdfImageCompression.Jpeg) == 0)
                         UseCcittG4(page, image);
                 }
+                // PDFsharp checks the drawing of a PDF/A document for structure, so PDF/A is set once the pages are drawn.
+                if (Settings.PdfACompatible)
+                    document.SetPdfA();
                 document.Save(stream, false);
             }
         }
