@@ -38,7 +38,10 @@ namespace Vintasoft.Imaging
         /// </summary>
         public VintasoftImage(string file)
         {
-            var first = ImageLoader.Load(File.ReadAllBytes(file), Path.GetFullPath(file))[0];
+            var pages = ImageLoader.Load(File.ReadAllBytes(file), Path.GetFullPath(file));
+            for (var i = 1; i < pages.Count; i++)
+                pages[i].Dispose();
+            var first = pages[0];
             _bitmap = first._bitmap;
             _bitsPerPixel = first._bitsPerPixel;
             _resolution = first._resolution;
