@@ -236,7 +236,7 @@ namespace Telmevio.DocuRouter.Common
         }
 
         /// <summary>
-        /// Returns a copy of the appendix search criteria (null when there are none), their file cabinet
+        /// Returns a copy of the appendix search criteria (empty when none were set), their file cabinet
         /// (empty = the main one) and their mode.
         /// </summary>
         public MetadataCollection GetAppendixSearchCriteria(out Guid fileCabinet, out SearchMode mode)
@@ -244,7 +244,7 @@ namespace Telmevio.DocuRouter.Common
             var search = GetVariable(AppendixSearchCriteriaVariable)?.Value as DocuwareSearchType;
             mode = search?.SearchMode ?? SearchMode.Auto;
             fileCabinet = search?.SearchCriteria?.FileCabinetGuid ?? Guid.Empty;
-            return search == null ? null : Copy(search.SearchCriteria);
+            return Copy(search?.SearchCriteria);
         }
 
         /// <summary>
