@@ -44,25 +44,34 @@ namespace Telmevio.Tests.Admin
             DocuwareStandIn.AddCabinet(data, Cabinet, "Invoices", Dialog, "Search", "COMPANY", "STATUS");
             _server = DocuwareStandIn.Start(data);
 
-            var provider = new SettingsProvider(SettingsFile);
-            provider.CreateConfiguration("Invoices");
-            provider.CreateConfiguration("Blank");
-            var configuration = new MailRobotConfiguration(provider.Configurations["Invoices"])
-                                    {
-                                        DocuwareServer = _server.Url,
-                                        DocuwareOrganization = "Demo",
-                                        DocuwareUserName = "robot",
-                                        DocuwarePassword = "secret",
-                                        DocuwareFileCabinet = Cabinet,
-                                        DocuwareSearchDialog = Dialog,
-                                        AppendixFiles = "a.pdf;b.pdf",
-                                        SendAsOriginal = true
-                                    };
-            configuration.SaveConfiguration();
+            // xunit calls no Dispose when the constructor fails, so the stand-in is ended here then.
+            try
+            {
+                var provider = new SettingsProvider(SettingsFile);
+                provider.CreateConfiguration("Invoices");
+                provider.CreateConfiguration("Blank");
+                var configuration = new MailRobotConfiguration(provider.Configurations["Invoices"])
+                                        {
+                                            DocuwareServer = _server.Url,
+                                            DocuwareOrganization = "Demo",
+                                            DocuwareUserName = "robot",
+                                            DocuwarePassword = "secret",
+                                            DocuwareFileCabinet = Cabinet,
+                                            DocuwareSearchDialog = Dialog,
+                                            AppendixFiles = "a.pdf;b.pdf",
+                                            SendAsOriginal = true
+                                        };
+                configuration.SaveConfiguration();
 
-            _form = Program.CreateMainForm();
-            _form.Show();
-            Pump();
+                _form = Program.CreateMainForm();
+                _form.Show();
+                Pump();
+            }
+            catch
+            {
+                _server.Dispose();
+                throw;
+            }
         }
 
         public void Dispose()
