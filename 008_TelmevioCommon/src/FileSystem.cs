@@ -121,18 +121,23 @@ namespace Telmevio.Common
         {
             if (string.IsNullOrWhiteSpace(namePattern)) return;
 
+            // The files are moved aside first, so that no file of the list is overwritten by another one's new name.
+            var aside = files.ConvertAll(file =>
+            {
+                var path = file.Path + "." + Guid.NewGuid().ToString("N");
+                File.Move(file.Path, path);
+                return path;
+            });
+
             var counters = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase);
             var result = new List<TelmevioFile>(files.Count);
-            foreach (var file in files)
+            for (var i = 0; i < files.Count; i++)
             {
-                var extension = Path.GetExtension(file.Path);
-                var target = Path.Combine(Path.GetDirectoryName(file.Path), GetIncrementedName(namePattern, extension, option, counters));
-                if (!string.Equals(target, file.Path, StringComparison.Ordinal))
-                {
-                    if (File.Exists(target)) File.Delete(target);
-                    File.Move(file.Path, target);
-                }
-                result.Add(new TelmevioFile { Path = target, Convertible = file.Convertible });
+                var extension = Path.GetExtension(files[i].Path);
+                var target = Path.Combine(Path.GetDirectoryName(files[i].Path), GetIncrementedName(namePattern, extension, option, counters));
+                if (File.Exists(target)) File.Delete(target);
+                File.Move(aside[i], target);
+                result.Add(new TelmevioFile { Path = target, Convertible = files[i].Convertible });
             }
             files = result;
         }

@@ -43,11 +43,13 @@ namespace Telmevio.Tests.Common
         public void NormalizeFiles_IncrementsOverWholeFilename()
         {
             var folder = NewFolder();
-            var files = new List<TelmevioFile> { NewFile(folder, "a.pdf"), NewFile(folder, "b.pdf"), NewFile(folder, "c.docx") };
+            var files = new List<TelmevioFile> { NewFile(folder, "a.pdf"), NewFile(folder, "Invoice.pdf"), NewFile(folder, "c.docx") };
 
             FileSystem.NormalizeFiles(ref files, "Invoice", RenameOption.IncrementWholeFilename);
 
             Assert.Equal(new[] { "Invoice.pdf", "Invoice_1.pdf", "Invoice_2.docx" }, files.ConvertAll(f => Path.GetFileName(f.Path)));
+            Assert.Equal("a.pdf", File.ReadAllText(files[0].Path));
+            Assert.Equal("Invoice.pdf", File.ReadAllText(files[1].Path));
         }
 
         [Fact]
