@@ -191,7 +191,7 @@ namespace Telmevio.DocuRouter.Common
 
                         // if a password is defined for attached pdf's, we need to add a variable for it
                         if (configuration.ProtectPdfFiles && configuration.PasswordForPdfFiles.Contains("{"))
-                            _variables.Add(configuration.PasswordForPdfFiles.TrimStart('{').TrimEnd('}'), string.Empty);
+                            _variables[configuration.PasswordForPdfFiles.TrimStart('{').TrimEnd('}')] = string.Empty;
 
                         foreach (Metadata item in document.MetadataList)
                         {

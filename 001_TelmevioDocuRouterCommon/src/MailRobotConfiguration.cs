@@ -202,18 +202,17 @@ namespace Telmevio.DocuRouter.Common
         }
 
         /// <summary>
-        /// Returns every variable's name and every placeholder key found in the variables' values
+        /// Returns every variable's name, then every placeholder key found in the variables' values
         /// ("DW:Field", "DWA:Field", names), each mapped to null to be filled per document.
         /// </summary>
         public Dictionary<string, string> GetVariablesWithPlaceholders()
         {
             var result = new Dictionary<string, string>();
             foreach (var variable in Variables)
-            {
                 result[variable.Name] = null;
+            foreach (var variable in Variables)
                 foreach (var placeholder in variable.GetPlaceholdersWithValues().Keys)
                     result[placeholder] = null;
-            }
             return result;
         }
 

@@ -12,6 +12,7 @@ using Vintasoft.Imaging.Pdf.Tree.Fonts;
 using Vintasoft.Imaging.Pdf.Tree;
 using Vintasoft.Imaging;
 using Vintasoft.Imaging.Pdf;
+using Vintasoft.Imaging.Utils;
 using Telmevio.Common;
 using Vintasoft.Imaging.Ocr.Tesseract;
 using Vintasoft.Imaging.Ocr;
@@ -926,8 +927,11 @@ namespace Telmevio.Imaging
                         (int)page.DefaultResolution.Horizontal);
                     var point1 = region2.Location;
                     var point2 = new PointF(region2.Right, region2.Bottom);
-                    // This gives the same rectangle as region2, built again from its corners.
-                    var region3 = new RectangleF(point1, new SizeF(point2.X - point1.X, point2.Y - point1.Y));
+                    // The region is carried from image space (origin top left) into page space
+                    // (origin bottom left), where the text region is addressed.
+                    var transform = page.GetTrasformFromPageSpaceToImageSpace(page.DefaultResolution);
+                    transform.Invert();
+                    var region3 = GraphicsUtils.TransformRect(new RectangleF(point1, new SizeF(point2.X - point1.X, point2.Y - point1.Y)), PointFAffineTransform.FromMatrix(transform));
 
                     // Missing text regions yield an empty string and do not throw.
                     var text = page.TextRegion?.GetSubregion(region3, PdfTextSelectionMode.Glyph)?.TextContent ?? string.Empty;

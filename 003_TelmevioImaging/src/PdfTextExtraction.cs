@@ -94,7 +94,22 @@ namespace Telmevio.Imaging
 
         public string GetTextFromRegion(Stream dataStream, System.Drawing.Rectangle rect)
         {
-            return $"Under contrcution....";
+            try
+            {
+                // Open PDF document from the stream and read first page
+                using (PdfDocument doc = new PdfDocument(dataStream))
+                {
+                    if(doc.Pages.Count == 0)
+                        throw new Exception("Document does not contain pages.");
+
+                    return GetTextFromRegion(doc.Pages[0], rect);
+                };
+            }
+            catch(Exception ex)
+            {
+                Log.Error($"Cannot extract textual information from stream. Reason: {ex.Message}", ex);
+            }
+            return string.Empty;
         }
 
         public List<int> GetPagesMatchingText(TelmevioFile file, TelmevioOcr ocrSettings, string matchValue, MatchRule rule, string regex, out List<TelmevioOcr> matchingOcrs)

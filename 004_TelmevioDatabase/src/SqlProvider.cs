@@ -144,12 +144,11 @@ namespace Telmevio.Database
                 _command.CommandText = query;
                 object val = _command.ExecuteScalar();
                 // Both a missing row (null) and a SQL NULL (DBNull) return defaultValue. Any other
-                // value must already be a string, or the cast throws and is logged and rethrown
-                // below.
+                // value (a number or a date as well) is returned as text.
                 if (val == null || val == DBNull.Value)
                     return defaultValue;
                 else
-                    return (string)val;
+                    return val.ToString();
             }
             catch (Exception ex)
             {

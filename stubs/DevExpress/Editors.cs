@@ -247,6 +247,18 @@ namespace DevExpress.XtraEditors
             UpdateEditText();
         }
 
+        /// <summary>
+        /// Sends a typed value through <see cref="ValidateEditText"/> (and so through EditValueChanging) when
+        /// the editor is left, where NumericUpDown would set it directly.
+        /// </summary>
+        protected override void UpdateEditText()
+        {
+            if (UserEdit)
+                ValidateEditText();
+            else
+                base.UpdateEditText();
+        }
+
         private void ChangeValue(decimal value)
         {
             value = Math.Max(Minimum, Math.Min(Maximum, Properties.IsFloatValue ? value : Math.Round(value)));

@@ -98,11 +98,12 @@ namespace DocuRouter.Administration.UserControls
 
                 // check if the attribute is already there
                 ExtendedTag = ExtendedTag ?? new ExtendedTagAttribute();
-                // Attaches an ExtendedTagAttribute with HtmlEnabled set to false to the value
-                // object through TypeDescriptor and stores that same attribute in ExtendedTag, so
-                // the editor opened on this row sees it.
+                // Attaches an ExtendedTagAttribute with the handed-in placeholders and HtmlEnabled
+                // set to false to the value object through TypeDescriptor and stores that same
+                // attribute in ExtendedTag, so the editor opened on this row sees it.
                 TypeDescriptor.AddAttributes(value, new Attribute[] { ExtendedTag = new ExtendedTagAttribute()
-                {   UIEditorPropertyValues = new Dictionary<string, object>()
+                {   Placeholders = ExtendedTag.Placeholders,
+                    UIEditorPropertyValues = new Dictionary<string, object>()
                     { {"HtmlEnabled", false } }
                 } });
 
@@ -134,9 +135,10 @@ namespace DocuRouter.Administration.UserControls
             {
                 ExtendedTag = ExtendedTag ?? new ExtendedTagAttribute();
                 // The edited value is a different object from the one the grid was filled with, so
-                // the attribute is attached again to the new value.
+                // the attribute, with the same placeholders, is attached again to the new value.
                 TypeDescriptor.AddAttributes(args.ChangedItem.Value, new Attribute[] { ExtendedTag = new ExtendedTagAttribute()
-                {   UIEditorPropertyValues = new Dictionary<string, object>()
+                {   Placeholders = ExtendedTag.Placeholders,
+                    UIEditorPropertyValues = new Dictionary<string, object>()
                     { {"HtmlEnabled", false } }
                 } });
             }

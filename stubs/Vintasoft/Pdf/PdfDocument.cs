@@ -158,7 +158,10 @@ namespace Vintasoft.Imaging.Pdf
                 Load(File.ReadAllBytes(fileName));
         }
 
-        internal PdfDocument(Stream stream)
+        /// <summary>
+        /// Opens the document of a stream; the stream keeps its position.
+        /// </summary>
+        public PdfDocument(Stream stream)
         {
             var buffer = new MemoryStream();
             long position = stream.Position;

@@ -17,6 +17,7 @@ using Telmevio.Controls.Telmevio.Controls;
 using Telmevio.DocuRouter.Common;
 using Telmevio.Docuware;
 using Telmevio.Tests.Docuware;
+using Telmevio.Tests.PropertyGrid;
 using Xunit;
 using Timer = System.Windows.Forms.Timer;
 
@@ -267,7 +268,23 @@ namespace Telmevio.Tests.Admin
             var dialogs = (ToolStripComboBox)Find<ToolStrip>(page, "toolStrip1").Items["tsComboFileCabinets"];
             dialogs.SelectedIndex = 0;
             Pump();
-            SetField(page, "COMPANY", "{DW:COMPANY}");
+            // The search value's "..." editor offers the configuration's placeholders.
+            var grid = Find<PropertyGridEx>(page, "gridFields");
+            grid.SelectedGridItem = Row(grid, "Field: COMPANY", "Search Value");
+            Pump();
+            var timer = new Timer { Interval = 100 };
+            timer.Tick += (sender, args) =>
+                          {
+                              Form editor = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Modal);
+                              if (editor == null)
+                                  return;
+                              timer.Stop();
+                              UIEditorsTests.Pick(UIEditorsTests.Picker(editor), "DW:COMPANY");
+                              UIEditorsTests.Ok(editor);
+                          };
+            timer.Start();
+            PropertyGridExTests.EditorButton(grid).PerformClick();
+            timer.Dispose();
             Save();
 
             Guid cabinet;

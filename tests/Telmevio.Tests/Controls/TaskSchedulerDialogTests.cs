@@ -48,7 +48,15 @@ namespace Telmevio.Tests.Controls
 
             using (TaskSchedulerDialog dialog = Open())
             {
-                Get<SpinEdit>(dialog, "txtTimeInterval").EditValue = 15m;
+                SpinEdit spin = Get<SpinEdit>(dialog, "txtTimeInterval");
+                spin.EditValue = 15m;
+                // Interval 0, typed and then left, is refused as the buttons' and code's changes are.
+                Ui.Click(spin, new System.Drawing.Point(10, spin.Height / 2));
+                using (System.Diagnostics.Process xdotool = System.Diagnostics.Process.Start("xdotool", "key End BackSpace BackSpace type 0"))
+                    xdotool.WaitForExit();
+                Ui.PumpUntil(() => spin.Text == "0");
+                Get<ComboBoxEdit>(dialog, "comboDuration").Focus();
+                Ui.PumpUntil(() => false, 200);
                 Get<ComboBoxEdit>(dialog, "comboDuration").SelectedIndex = 3;
                 EnterUser(dialog, "bob", "secret");
                 Get<SimpleButton>(dialog, "btnOk").PerformClick();

@@ -125,9 +125,15 @@ namespace Telmevio.Tests.Imaging
             });
 
             // x 60..300 pt, y 79..108 pt from the top, in 300 dpi pixels.
-            var text = new PdfTextExtraction().GetTextFromRegion(new TelmevioFile { Path = path }, new Rectangle(250, 330, 1000, 120));
+            var region = new Rectangle(250, 330, 1000, 120);
+            var text = new PdfTextExtraction().GetTextFromRegion(new TelmevioFile { Path = path }, region);
+            string fromStream;
+            using (var stream = File.OpenRead(path))
+                fromStream = new PdfTextExtraction().GetTextFromRegion(stream, region);
 
             Assert.Equal("Invoice 4711", text);
+            Assert.Equal("Invoice 4711", fromStream);
+            Assert.Equal("Invoice 4711", OCR.ExtractText(new TelmevioFile { Path = path }, region));
         }
     }
 }

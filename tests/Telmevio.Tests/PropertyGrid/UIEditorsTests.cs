@@ -67,17 +67,17 @@ namespace Telmevio.Tests.PropertyGrid
             }
         }
 
-        private static PlaceholderComboBox Picker(Form dialog)
+        internal static PlaceholderComboBox Picker(Form dialog)
         {
             return All(dialog).OfType<ToolStrip>().SelectMany(s => s.Items.OfType<ToolStripPlaceholderComboBox>()).Single().ComboBoxTree;
         }
 
-        private static void Pick(PlaceholderComboBox picker, string name)
+        internal static void Pick(PlaceholderComboBox picker, string name)
         {
             picker.OnPlaceholderSelected(picker.FindPlaceholder(name).Single());
         }
 
-        private static void Ok(Form dialog)
+        internal static void Ok(Form dialog)
         {
             All(dialog).OfType<Button>().Single(b => b.DialogResult == DialogResult.OK).PerformClick();
         }

@@ -62,12 +62,13 @@ namespace Telmevio.Tests.Runner
             _s.Cabinet(_cabinet, _dialog, Fields, (Doc("4711"), pdf), (Doc("4712", "done"), _s.Pdf("Invoice 4712")));
             var settings = _s.SettingsFile(_s.Configuration("R7", _cabinet, _dialog,
                 Sql("Contact", "select contact from runner_customers where number = '{DW:CUSTOMER}'", "Sir or Madam"),
-                Variable("BodyPlainText", "Dear {Contact}"), Variable("CC", "office@example.com"), Variable("ReplyTo", "desk@example.com")));
+                Sql("Customers", "select count(*) from runner_customers", "none"), Variable("BodyPlainText", "Dear {Contact} ({Customers}), {Signature}"),
+                Variable("CC", "office@example.com"), Variable("ReplyTo", "desk@example.com"), Variable("Signature", "customer {DW:CUSTOMER}")));
 
             Run(settings, "R7");
 
             var mail = Assert.Single(_s.Mails());
-            Assert.Equal("c4711@example.com|office@example.com|desk@example.com|robot@example.com|Invoice 4711|Dear Anna Berg",
+            Assert.Equal("c4711@example.com|office@example.com|desk@example.com|robot@example.com|Invoice 4711|Dear Anna Berg (1), customer 10001",
                          string.Join("|", mail.To, mail.Cc, mail.ReplyTo, mail.From, mail.Subject, mail.TextBody.Trim()));
             var attachment = (MimePart)Assert.Single(mail.Attachments);
             Assert.Equal("Invoice_4711.pdf", attachment.FileName);
@@ -106,7 +107,7 @@ namespace Telmevio.Tests.Runner
             _s.Cabinet(appendixCabinet, Guid.NewGuid(), Fields, (Doc("4711"), _s.Pdf("Terms")));
             var settings = _s.SettingsFile(_s.Configuration("R9", _cabinet, _dialog,
                 Setting("AppendixFilesFromFileCabinet", true), Search("AppendixSearchCriteria", appendixCabinet, "NO", "{DW:NO}"),
-                Setting("MergeAttachments", true), Setting("ProtectPdfFiles", true), Setting("PasswordForPdfFiles", "{DW:PIN}")));
+                Setting("MergeAttachments", true), Setting("ProtectPdfFiles", true), Setting("PasswordForPdfFiles", "{Pin}"), Variable("Pin", "{DW:PIN}")));
 
             Run(settings, "R9");
 
