@@ -925,13 +925,11 @@ namespace Telmevio.Imaging
                         new RectangleF { Location = region.Location, Size = region.Size },
                         300,
                         (int)page.DefaultResolution.Horizontal);
-                    var point1 = region2.Location;
-                    var point2 = new PointF(region2.Right, region2.Bottom);
                     // The region is carried from image space (origin top left) into page space
                     // (origin bottom left), where the text region is addressed.
                     var transform = page.GetTrasformFromPageSpaceToImageSpace(page.DefaultResolution);
                     transform.Invert();
-                    var region3 = GraphicsUtils.TransformRect(new RectangleF(point1, new SizeF(point2.X - point1.X, point2.Y - point1.Y)), PointFAffineTransform.FromMatrix(transform));
+                    var region3 = GraphicsUtils.TransformRect(region2, PointFAffineTransform.FromMatrix(transform));
 
                     // Missing text regions yield an empty string and do not throw.
                     var text = page.TextRegion?.GetSubregion(region3, PdfTextSelectionMode.Glyph)?.TextContent ?? string.Empty;

@@ -272,19 +272,11 @@ namespace Telmevio.Tests.Admin
             var grid = Find<PropertyGridEx>(page, "gridFields");
             grid.SelectedGridItem = Row(grid, "Field: COMPANY", "Search Value");
             Pump();
-            var timer = new Timer { Interval = 100 };
-            timer.Tick += (sender, args) =>
-                          {
-                              Form editor = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Modal);
-                              if (editor == null)
-                                  return;
-                              timer.Stop();
-                              UIEditorsTests.Pick(UIEditorsTests.Picker(editor), "DW:COMPANY");
-                              UIEditorsTests.Ok(editor);
-                          };
-            timer.Start();
-            PropertyGridExTests.EditorButton(grid).PerformClick();
-            timer.Dispose();
+            UIEditorsTests.OpenEditor(grid, editor =>
+            {
+                UIEditorsTests.Pick(UIEditorsTests.Picker(editor), "DW:COMPANY");
+                UIEditorsTests.Ok(editor);
+            });
             Save();
 
             Guid cabinet;

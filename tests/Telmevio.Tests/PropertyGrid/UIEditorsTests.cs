@@ -39,22 +39,30 @@ namespace Telmevio.Tests.PropertyGrid
                 Application.DoEvents();
                 grid.SelectedGridItem = PropertyGridExTests.ShownRows(grid)["Variable"][0];
                 Application.DoEvents();
-
-                Timer timer = new Timer { Interval = 100 };
-                timer.Tick += (sender, args) =>
-                              {
-                                  Form dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Modal);
-                                  if (dialog == null)
-                                      return;
-                                  timer.Stop();
-                                  drive(dialog);
-                              };
-                timer.Start();
-                PropertyGridExTests.EditorButton(grid).PerformClick();
-                timer.Dispose();
+                OpenEditor(grid, drive);
 
                 return grid.Item[index].Value;
             }
+        }
+
+        /// <summary>
+        /// Opens the selected row's editor through the grid's "..." button and lets <paramref name="drive"/>
+        /// work the dialog once it shows.
+        /// </summary>
+        internal static void OpenEditor(PropertyGridEx grid, Action<Form> drive)
+        {
+            Timer timer = new Timer { Interval = 100 };
+            timer.Tick += (sender, args) =>
+                          {
+                              Form dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Modal);
+                              if (dialog == null)
+                                  return;
+                              timer.Stop();
+                              drive(dialog);
+                          };
+            timer.Start();
+            PropertyGridExTests.EditorButton(grid).PerformClick();
+            timer.Dispose();
         }
 
         private static IEnumerable<Control> All(Control parent)
