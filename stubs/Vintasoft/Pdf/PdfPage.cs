@@ -71,7 +71,8 @@ namespace Vintasoft.Imaging.Pdf.Tree
         }
 
         /// <summary>
-        /// The text of the page, in lines of symbols with their fonts.
+        /// The text of the page, in lines of symbols with their fonts. A symbol's box spans its advance on the base line
+        /// (not the narrower ink of its glyph), so the gap between two boxes is the space between their advances.
         /// </summary>
         public PdfTextRegion TextRegion
         {
@@ -79,7 +80,7 @@ namespace Vintasoft.Imaging.Pdf.Tree
             {
                 return _textRegion ?? (_textRegion = new PdfTextRegion(Document.TextSource.GetPage(Index + 1).Letters.Select(l =>
                     new PdfTextRegionSymbol(l.Value,
-                        new RectangleF((float)l.BoundingBox.Left, (float)l.BoundingBox.Bottom, (float)l.BoundingBox.Width, (float)l.BoundingBox.Height),
+                        new RectangleF((float)l.StartBaseLine.X, (float)l.BoundingBox.Bottom, (float)(l.EndBaseLine.X - l.StartBaseLine.X), (float)l.BoundingBox.Height),
                         (float)l.StartBaseLine.Y, (float)l.PointSize, Document.GetFont(l.FontName)))));
             }
         }

@@ -18,7 +18,7 @@ namespace Vintasoft.Imaging.Pdf.Content.TextExtraction
         /// <summary>Symbols whose centre lies inside the rectangle.</summary>
         Region,
 
-        /// <summary>Symbols whose glyph box touches the rectangle.</summary>
+        /// <summary>Symbols whose box touches the rectangle.</summary>
         Glyph
     }
 

@@ -120,6 +120,7 @@ namespace Telmevio.Tests.Imaging
             var path = PdfTestFiles.Create("text.pdf", 1, (g, i) =>
             {
                 PdfTestFiles.Text(g, "Invoice 4711", 72, 100);
+                PdfTestFiles.Text(g, "1.234,51", 200, 100, "DejaVu Sans Mono");
                 PdfTestFiles.Text(g, "Right", 400, 100);
                 PdfTestFiles.Text(g, "Total 99", 72, 300);
             });
@@ -131,9 +132,9 @@ namespace Telmevio.Tests.Imaging
             using (var stream = File.OpenRead(path))
                 fromStream = new PdfTextExtraction().GetTextFromRegion(stream, region);
 
-            Assert.Equal("Invoice 4711", text);
-            Assert.Equal("Invoice 4711", fromStream);
-            Assert.Equal("Invoice 4711", OCR.ExtractText(new TelmevioFile { Path = path }, region));
+            Assert.Equal("Invoice 4711 1.234,51", text);
+            Assert.Equal("Invoice 4711 1.234,51", fromStream);
+            Assert.Equal("Invoice 4711 1.234,51", OCR.ExtractText(new TelmevioFile { Path = path }, region));
         }
     }
 }
