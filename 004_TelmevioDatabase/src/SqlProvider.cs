@@ -213,8 +213,8 @@ namespace Telmevio.Database
 
         public void ExecuteNonQuery(string query, out int affectedRows)
         {
-            // Stays -1 when the command fails, because the failure is logged but not rethrown; -1
-            // is the only signal of failure to the caller.
+            // Stays -1 when the command fails; the failure is logged and rethrown, so callers of
+            // both overloads learn of it.
             affectedRows = -1;
 
             try
@@ -231,6 +231,7 @@ namespace Telmevio.Database
                     // The exception object is not passed to the logger, so only the message is
                     // recorded.
                     _Log.Error("Unable to ExecuteNonQuery: " + ex.Message);
+                    throw new Exception(ex.Message, ex);
                 }
             }
             finally

@@ -31,6 +31,7 @@ namespace Telmevio.Tests.Database
                 Assert.Equal("Bob", provider.ExecuteScalar("select name from customers where id = 2", "none"));
                 Assert.Equal("none", provider.ExecuteScalar("select name from customers where id = 3", "none"));
                 Assert.Equal("none", provider.ExecuteScalar("select note from customers where id = 1", "none"));
+                Assert.Equal("2", provider.ExecuteScalar("select count(*) from customers", "none"));
 
                 var table = provider.ExecuteQuery("select id, name from customers order by id");
                 Assert.Equal(2, table.Rows.Count);
@@ -41,8 +42,8 @@ namespace Telmevio.Tests.Database
                 int affected;
                 provider.ExecuteNonQuery("update customers set note = 'x'", out affected);
                 Assert.Equal(2, affected);
-                provider.ExecuteNonQuery("update missing_table set note = 'x'", out affected);
-                Assert.Equal(-1, affected);
+                Assert.ThrowsAny<System.Exception>(() => provider.ExecuteNonQuery("update missing_table set note = 'x'"));
+                Assert.ThrowsAny<System.Exception>(() => provider.ExecuteNonQuery("update missing_table set note = 'x'", out affected));
             }
         }
 
