@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Text.RegularExpressions;
 using Telmevio.Common;
 using Telmevio.Configuration;
 using Telmevio.Database;
@@ -21,7 +22,7 @@ namespace Telmevio.DocuRouter.Common
 
         private static readonly ILog _Log = LogManager.GetLogger(MethodBase.GetCurrentMethod().DeclaringType);
 
-        private List<MailRobotConfiguration> _configurations;
+        private List<MailRobotConfiguration> _configurations = new List<MailRobotConfiguration>();
         private PlatformServicesProxy _dms;
 
         private SettingsProvider _sp;
@@ -60,6 +61,7 @@ namespace Telmevio.DocuRouter.Common
                 throw new ArgumentNullException("configuration");
 
             _sp = configuration.BaseConfiguration.SettingsProvider;
+            _configurations.Add(configuration);
         }
 
         #endregion
@@ -219,13 +221,22 @@ namespace Telmevio.DocuRouter.Common
                                                              variable.Name,
                                                              variable.Value);
 
-                                            // Replace all placeholders in query
                                             var sqlVariable = (SettingTypes.SqlType)variable.Value;
-                                            var query = ReplacePlaceholders(sqlVariable.Query, _variables);
+                                            var databaseType = sqlVariable.DatabaseType.ToEnumValue<Database.DatabaseType>();
 
                                             // Execute scalar command to gather a value
-                                            using (var sqlProvider = new SqlProvider(sqlVariable.DatabaseType.ToEnumValue<Database.DatabaseType>(), sqlVariable.ConnectionString))
+                                            using (var sqlProvider = new SqlProvider(databaseType, sqlVariable.ConnectionString))
                                             {
+                                                // Replace all placeholders in query by parameters ('{Name}' with its quotes)
+                                                var parameterCount = 0;
+                                                var query = Regex.Replace(sqlVariable.Query, @"('?)\{([^{}]+)\}\1", match =>
+                                                {
+                                                    if (!_variables.ContainsKey(match.Groups[2].Value))
+                                                        return match.Value;
+                                                    var parameterName = "@p" + parameterCount++;
+                                                    sqlProvider.AddParameter(parameterName, ReplacePlaceholders(_variables[match.Groups[2].Value], _variables) ?? string.Empty);
+                                                    return databaseType == Database.DatabaseType.OleDb || databaseType == Database.DatabaseType.Odbc ? "?" : parameterName;
+                                                });
                                                 var value = sqlProvider.ExecuteScalar(query, variable.DefaultValue);
                                                 _variables[variable.Name] = value;
                                             }
@@ -413,6 +424,8 @@ namespace Telmevio.DocuRouter.Common
                                             filename = appendixFilenames[sourceFile.Path];
 
                                         var destinationFile = Path.Combine(workingDirectory, filename + sourceFile.FileInfo.Extension);
+                                        for (var i = 1; File.Exists(destinationFile); i++)
+                                            destinationFile = Path.Combine(workingDirectory, filename + "_" + i + sourceFile.FileInfo.Extension);
 
                                         _Log.DebugFormat("Copy attachment {0} to {1}...", sourceFile.Path, destinationFile);
                                         _Log.DebugFormat("Target already exists (False=good!): {0}", File.Exists(destinationFile));

@@ -116,13 +116,16 @@ namespace Telmevio.DocuRouter.Common
                 msg.To.Add(r);
 
             if (!string.IsNullOrWhiteSpace(cc))
-                msg.CC.Add(cc);
+                foreach (var address in SplitAddresses(cc))
+                    msg.CC.Add(address);
 
             if (!string.IsNullOrWhiteSpace(bcc))
-                msg.Bcc.Add(bcc);
+                foreach (var address in SplitAddresses(bcc))
+                    msg.Bcc.Add(address);
 
             if (!string.IsNullOrWhiteSpace(replyTo))
-                msg.ReplyToList.Add(replyTo);
+                foreach (var address in SplitAddresses(replyTo))
+                    msg.ReplyToList.Add(address);
 
             msg.Subject = subject;
             msg.IsBodyHtml = sendAsHtml;
@@ -190,8 +193,8 @@ namespace Telmevio.DocuRouter.Common
         public void SendSimpleErrorReport(string from, string recipient, string errorTitle,
             string errorMessage, Exception exception)
         {
-            // The "hh" format gives a 12-hour clock without AM/PM, so 14:05 is shown as 02:05.
-            errorTitle = Utils.GetProductName() + " - " + DateTime.Now.ToString("yyyy-MM-dd hh:mm:ss") + " - " + errorTitle;
+            // The "HH" format gives the 24-hour clock, so 14:05 is shown as 14:05.
+            errorTitle = Utils.GetProductName() + " - " + DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss") + " - " + errorTitle;
             var message = "Something went wrong: \n" + errorMessage;
 
             if (exception != null)

@@ -245,7 +245,7 @@ namespace Telmevio.Database
             }
         }
 
-        private void AddParameter(string name, object value)
+        public void AddParameter(string name, object value)
         {
             DbParameter parameter = _command.CreateParameter();
             parameter.ParameterName = name;

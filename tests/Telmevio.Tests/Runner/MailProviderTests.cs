@@ -31,12 +31,15 @@ namespace Telmevio.Tests.Runner
             var provider = Provider();
             provider.Attachments.Add(new AttachmentFile { Path = _s.Pdf("Report 1"), AliasName = "Alias.pdf" });
 
-            Assert.True(provider.SendMail("robot@example.com", "a@example.com;b@example.com", "", "", "desk@example.com", "Subject", "<b>Hi</b>", true));
+            Assert.True(provider.SendMail("robot@example.com", "a@example.com;b@example.com", "c@example.com;d@example.com", "e@example.com;f@example.com",
+                                          "desk@example.com", "Subject", "<b>Hi</b>", true));
             Provider().SendSimpleErrorReport("robot@example.com", "admin@example.com", "Run failed", "No connection", new InvalidOperationException("Boom"));
 
             var mails = _s.Mails();
             Assert.Equal(2, mails.Count);
             Assert.Equal(new[] { "a@example.com", "b@example.com" }, mails[0].To.Mailboxes.Select(m => m.Address));
+            Assert.Equal(new[] { "c@example.com", "d@example.com" }, mails[0].Cc.Mailboxes.Select(m => m.Address));
+            Assert.Equal("a@example.com, b@example.com, c@example.com, d@example.com, e@example.com, f@example.com", mails[0].Headers["X-RcptTo"]);
             Assert.Equal("<b>Hi</b>", mails[0].HtmlBody.Trim());
             Assert.Equal("Alias.pdf", Assert.Single(mails[0].Attachments).ContentDisposition.FileName);
             Assert.EndsWith(" - Run failed", mails[1].Subject);

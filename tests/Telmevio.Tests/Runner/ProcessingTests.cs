@@ -56,10 +56,12 @@ namespace Telmevio.Tests.Runner
             {
                 sql.ExecuteNonQuery("drop table if exists runner_customers");
                 sql.ExecuteNonQuery("create table runner_customers (number varchar(20), contact varchar(50))");
-                sql.ExecuteNonQuery("insert into runner_customers values ('10001', 'Anna Berg')");
+                sql.ExecuteNonQuery("insert into runner_customers values ('O''Hara', 'Anna Berg')");
             }
             var pdf = _s.Pdf("Invoice 4711");
-            _s.Cabinet(_cabinet, _dialog, Fields, (Doc("4711"), pdf), (Doc("4712", "done"), _s.Pdf("Invoice 4712")));
+            var document = Doc("4711");
+            document["CUSTOMER"] = "O'Hara";
+            _s.Cabinet(_cabinet, _dialog, Fields, (document, pdf), (Doc("4712", "done"), _s.Pdf("Invoice 4712")));
             var settings = _s.SettingsFile(_s.Configuration("R7", _cabinet, _dialog,
                 Sql("Contact", "select contact from runner_customers where number = '{DW:CUSTOMER}'", "Sir or Madam"),
                 Sql("Customers", "select count(*) from runner_customers", "none"), Variable("BodyPlainText", "Dear {Contact} ({Customers}), {Signature}"),
@@ -68,7 +70,7 @@ namespace Telmevio.Tests.Runner
             Run(settings, "R7");
 
             var mail = Assert.Single(_s.Mails());
-            Assert.Equal("c4711@example.com|office@example.com|desk@example.com|robot@example.com|Invoice 4711|Dear Anna Berg (1), customer 10001",
+            Assert.Equal("c4711@example.com|office@example.com|desk@example.com|robot@example.com|Invoice 4711|Dear Anna Berg (1), customer O'Hara",
                          string.Join("|", mail.To, mail.Cc, mail.ReplyTo, mail.From, mail.Subject, mail.TextBody.Trim()));
             var attachment = (MimePart)Assert.Single(mail.Attachments);
             Assert.Equal("Invoice_4711.pdf", attachment.FileName);
@@ -82,7 +84,8 @@ namespace Telmevio.Tests.Runner
         {
             Documents("4711");
             var appendixCabinet = Guid.NewGuid();
-            _s.Cabinet(appendixCabinet, Guid.NewGuid(), Fields, (Doc("4711", "x", "Conditions"), _s.Pdf("Terms")), (Doc("9999", "x", "Other"), _s.Pdf("Other")));
+            _s.Cabinet(appendixCabinet, Guid.NewGuid(), Fields, (Doc("4711", "x", "Conditions"), _s.Pdf("Terms")), (Doc("9999", "x", "Other"), _s.Pdf("Other")),
+                       (Doc("4711", "x", "Conditions"), _s.Pdf("Terms 2")));
             var note = Path.Combine(_s.Folder, "note.txt");
             File.WriteAllText(note, "note");
             var settings = _s.SettingsFile(
@@ -95,7 +98,7 @@ namespace Telmevio.Tests.Runner
 
             var mails = _s.Mails();
             Assert.Equal(2, mails.Count);
-            Assert.Equal("Invoice_4711.pdf, Terms_Conditions.pdf", Attachments(mails[0]));
+            Assert.Equal("Invoice_4711.pdf, Terms_Conditions.pdf, Terms_Conditions_1.pdf", Attachments(mails[0]));
             Assert.Equal("Invoice_4711.pdf, note.txt, Price_list.pdf", Attachments(mails[1]));
         }
 
@@ -198,6 +201,7 @@ namespace Telmevio.Tests.Runner
 
             new ConfigurationProcessor(settings).ProcessConfiguration();
             Assert.Equal("from Active", Assert.Single(_s.Mails()).Subject);
+            new ConfigurationProcessor(_s.SettingsFile()).ProcessConfiguration();
         }
     }
 }
