@@ -254,9 +254,9 @@ namespace Telmevio.Imaging
             // Set image compression.
             PdfImageCompression pdfCompressionMethode;
 
-            // Only the first page decides the compression. CCITT G4 is chosen for a bitonal first
-            // page, otherwise the PdfImageCompression setting is used.
-            if (pagesForPdf[0].BitsPerPixel == 1)
+            // CCITT G4 only fits bitonal data, so it is chosen only when every page is bitonal;
+            // a single colour or grey page makes all pages use the PdfImageCompression setting.
+            if (pagesForPdf.All(page => page.BitsPerPixel == 1))
             {
                 pdfCompressionMethode = PdfImageCompression.CcittFaxG42D;
             }
@@ -824,8 +824,10 @@ namespace Telmevio.Imaging
             }
 
             // Taken before any insert below, so only a 0 passed by the caller causes the first
-            // document's split page to be removed as well.
+            // document's split page to be removed as well, and only a last page index passed by
+            // the caller causes the final document's last page to be removed.
             var removeFirstPage = pagesToSplit.Contains(0);
+            var removeLastPage = pagesToSplit.Contains(pages.Count - 1);
 
             // Split-before mode: page 0 is added as a split point so the loop has a start for the
             // first output document. removeFirstPage is read before this insert, so it reflects
@@ -877,11 +879,12 @@ namespace Telmevio.Imaging
                 {
                     if (removeSplitPage && pagesTmp.Count > 0)
                     {
-                        // The first document keeps its split page unless the caller asked for page
-                        // 0. Every later document loses its first page (or its last page in
-                        // split-after mode), because firstPageIsRemoved is set after the first
-                        // document is written.
-                        if (firstPageIsRemoved || removeFirstPage)
+                        // Split-before mode: the first document keeps its split page unless the
+                        // caller asked for page 0. Every later document loses its first page,
+                        // because firstPageIsRemoved is set after the first document is written.
+                        // Split-after mode: each document loses its last page, the split page,
+                        // except the final one when the caller did not ask for the last page.
+                        if (splitAfterPage ? (i < pages.Count - 1 || removeLastPage) : (firstPageIsRemoved || removeFirstPage))
                         {
                             var removeIndex = splitAfterPage ? pagesTmp.Count - 1 : 0;
                             _Log.InfoFormat("Removing {0} page of new document", splitAfterPage ? "last" : "first");
@@ -1055,7 +1058,7 @@ namespace Telmevio.Imaging
                 {
                     // PDFs are opened through PdfDocumentController with a custom font programs
                     // controller before the pages are added from the same stream.
-                    pdfStream = new FileStream(file.Path, FileMode.Open, FileAccess.ReadWrite);
+                    pdfStream = new FileStream(file.Path, FileMode.Open, FileAccess.Read);
 
                     pdfDocument = PdfDocumentController.OpenDocument(pdfStream);
 

@@ -657,9 +657,10 @@ namespace Telmevio.Imaging
             }
             catch (Exception ex)
             {
-                // Errors are logged and swallowed; the caller receives an empty string, the same
-                // as "nothing recognized", which the Empty rule then matches.
+                // Errors are logged and thrown on, so a failure is not taken for "nothing
+                // recognized", which the Empty rule would match.
                 _Log.Error("Cannot RecognizeRegion: "  + ex.Message, ex);
+                throw;
             }
 
             return result;

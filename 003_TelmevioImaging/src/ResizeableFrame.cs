@@ -141,9 +141,8 @@ namespace Telmevio.Imaging
       get { return _rect.Location; }
       set
       {
-        // Changes only the zoomed rectangle. _originalRect follows only through the Rectangle
-        // setter or TestIfRectInsideArea.
-        _rect.Location = value; Refresh();
+        // Takes zoomed coordinates; _originalRect follows, so a later zoom keeps the edit.
+        _rect.Location = value; _originalRect = GetResizedRectangle(_rect, _zoomFactor, true); Refresh();
       }
     }
 
@@ -153,7 +152,7 @@ namespace Telmevio.Imaging
       get { return _rect.Size; }
       set
       {
-        _rect.Size = value; Refresh();
+        _rect.Size = value; _originalRect = GetResizedRectangle(_rect, _zoomFactor, true); Refresh();
       }
     }
     [System.ComponentModel.Category("Layout")]

@@ -57,6 +57,12 @@ namespace Telmevio.Tests.Imaging
                 frame.ZoomFactor = 2;
                 Assert.Equal(new Rectangle(140, 140, 240, 160), frame.Rectangle);
                 Assert.Equal(new Rectangle(70, 70, 120, 80), frame.UnzoomedRectangle);
+
+                // Location and size typed into the property grid (zoomed) survive the next zoom.
+                frame.Location = new Point(120, 140);
+                frame.Size = new Size(200, 160);
+                frame.ZoomFactor = 1;
+                Assert.Equal(new Rectangle(60, 70, 100, 80), frame.Rectangle);
                 frame.Dispose();
             }
             finally

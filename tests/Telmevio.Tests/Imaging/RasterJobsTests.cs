@@ -96,7 +96,7 @@ namespace Telmevio.Tests.Imaging
         {
             var text = Path.Combine(_dir, "notes.txt");
             File.WriteAllText(text, "not an image");
-            var files = new List<TelmevioFile> { Png("a.png", 400, 300, "A"), text, Png("b.png", 300, 400, "B") };
+            var files = new List<TelmevioFile> { Tiff("a.tif", Png("a.png", 400, 300, "A")), text, Png("b.png", 300, 400, "B") };
             var output = Path.Combine(_dir, "out.pdf");
             var store = Path.Combine(_dir, "store");
 
@@ -105,6 +105,10 @@ namespace Telmevio.Tests.Imaging
             Assert.Equal(pages, File.Exists(output) ? PdfTestFiles.PageTexts(output).Length : 0);
             Assert.Equal(copied, Directory.Exists(store) ? Directory.GetFiles(store).Length : 0);
             Assert.False(files[1].Convertible);
+            // The grey page after the bitonal scan keeps its 8-bit samples.
+            if (pages > 0)
+                using (var pdf = UglyToad.PdfPig.PdfDocument.Open(output))
+                    Assert.Equal(8, pdf.GetPage(pages).GetImages().Single().BitsPerComponent);
         }
 
         [Fact]
@@ -151,10 +155,12 @@ namespace Telmevio.Tests.Imaging
             Assert.Equal(new[] { 0, 2, 4 }, Converter.GetPagesToSplit(pdf.Path, 2));
             var before = Converter.SplitFileAtPages(pdf, new List<int> { 2, 4 }, true);
             var after = Converter.SplitFileAtPages(pdf, new List<int> { 1, 3 }, false, true);
+            var afterRemoved = Converter.SplitFileAtPages(pdf, new List<int> { 1, 3 }, true, true);
             var tiffParts = Converter.SplitFileAtPages(tiff, new List<int> { 1 });
 
             Assert.Equal(new[] { "0,1", "3", "5" }, before.Select(f => string.Join(",", PdfPageIndexes(f.Path))));
             Assert.Equal(new[] { "0,1", "2,3", "4,5" }, after.Select(f => string.Join(",", PdfPageIndexes(f.Path))));
+            Assert.Equal(new[] { "0", "2", "4,5" }, afterRemoved.Select(f => string.Join(",", PdfPageIndexes(f.Path))));
             Assert.Equal(new[] { "300", "400,500" }, tiffParts.Select(f => string.Join(",", TiffWidths(f.Path))));
         }
 
@@ -164,6 +170,8 @@ namespace Telmevio.Tests.Imaging
             var pdf = new TelmevioFile { Path = PdfTestFiles.Create("a4.pdf", "Seite 1") };
 
             using (var thumbnail = Converter.GetThumbnail(pdf, new Size(100, 100)))
+            // A viewer holds the PDF open and lets others only read it.
+            using (new FileStream(pdf.Path, FileMode.Open, FileAccess.Read, FileShare.Read))
             using (var image = Converter.GetImage(pdf))
             {
                 Assert.Equal(new Size(70, 100), thumbnail.Size);
@@ -227,6 +235,24 @@ namespace Telmevio.Tests.Imaging
             Assert.Equal(pages, byOcr);
             Assert.Equal(pages, byText);
             Assert.Equal(pages.Length, read.Count);
+        }
+
+        [Fact]
+        public void GetPagesMatchingOcr_FailsWhenTheOcrEngineCannotStart()
+        {
+            var file = new TelmevioFile { Path = PdfOfWidths(1) };
+            var ocr = new TelmevioOcr { Language = OcrLanguage.Deu, Region = new RecognitionRegion(new RegionOfInterest(0, 0, 300, 300), OcrLanguage.Deu) };
+            var prefix = Environment.GetEnvironmentVariable("TESSDATA_PREFIX");
+            // tesseract finds no language data in an empty folder.
+            Environment.SetEnvironmentVariable("TESSDATA_PREFIX", _dir);
+            try
+            {
+                Assert.ThrowsAny<InvalidOperationException>(() => OCR.GetPagesMatchingOcr(file, ocr, "", MatchRule.Empty, null, ""));
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("TESSDATA_PREFIX", prefix);
+            }
         }
     }
 }
