@@ -233,70 +233,75 @@ namespace Telmevio.Imaging
             // Create image collection from the pages.
             var pagesForPdf = new ImageCollection();
 
-            // Iterate through all images.
-            foreach (var file in files)
+            try
             {
-                // Verify if page is valid.
-                if(file.Convertible) 
-                    pagesForPdf.Add(file.Path);
-            }
-
-            // Check if images are valid for the further operations.
-            if (pagesForPdf.Count == 0)
-            {
-                _Log.Debug("pagesForPdf.Count is zero. Nothing to convert.");
-                return;
-            }
-
-            // Set render settings.
-            SetRenderingSettings(ref pagesForPdf);
-
-            // Set image compression.
-            PdfImageCompression pdfCompressionMethode;
-
-            // CCITT G4 only fits bitonal data, so it is chosen only when every page is bitonal;
-            // a single colour or grey page makes all pages use the PdfImageCompression setting.
-            if (pagesForPdf.All(page => page.BitsPerPixel == 1))
-            {
-                pdfCompressionMethode = PdfImageCompression.CcittFaxG42D;
-            }
-            else
-            {
-                pdfCompressionMethode = PdfImageCompression;
-            }
-
-            using (var encoder = new PdfEncoder(true, pdfCompressionMethode))
-            {
-                // Set indication if "source PDF will be converted to PDF/A-1b format".
-                encoder.Settings.PdfACompatible = pdfACompatible;
-
-                using (ImageCollection pdfCompatiblePages = new ImageCollection())
+                // Iterate through all images.
+                foreach (var file in files)
                 {
-                    foreach (VintasoftImage page in pagesForPdf)
+                    // Verify if page is valid.
+                    if(file.Convertible) 
+                        pagesForPdf.Add(file.Path);
+                }
+
+                // Check if images are valid for the further operations.
+                if (pagesForPdf.Count == 0)
+                {
+                    _Log.Debug("pagesForPdf.Count is zero. Nothing to convert.");
+                    return;
+                }
+
+                // Set render settings.
+                SetRenderingSettings(ref pagesForPdf);
+
+                // Set image compression.
+                PdfImageCompression pdfCompressionMethode;
+
+                // CCITT G4 only fits bitonal data, so it is chosen only when every page is bitonal;
+                // a single colour or grey page makes all pages use the PdfImageCompression setting.
+                if (pagesForPdf.All(page => page.BitsPerPixel == 1))
+                {
+                    pdfCompressionMethode = PdfImageCompression.CcittFaxG42D;
+                }
+                else
+                {
+                    pdfCompressionMethode = PdfImageCompression;
+                }
+
+                using (var encoder = new PdfEncoder(true, pdfCompressionMethode))
+                {
+                    // Set indication if "source PDF will be converted to PDF/A-1b format".
+                    encoder.Settings.PdfACompatible = pdfACompatible;
+
+                    using (ImageCollection pdfCompatiblePages = new ImageCollection())
                     {
-                        try
+                        foreach (VintasoftImage page in pagesForPdf)
                         {
-                            if (IsImageValid(page))
+                            try
                             {
-                                pdfCompatiblePages.Add(page);
+                                if (IsImageValid(page))
+                                {
+                                    pdfCompatiblePages.Add(page);
+                                }
+                            }
+                            catch
+                            {
+                                throw new InvalidCastException("Imageformat can not be converted to PDF");
                             }
                         }
-                        catch
-                        {
-                            throw new InvalidCastException("Imageformat can not be converted to PDF");
-                        }
+
+                        // Save image collection to specified filename.
+                        pdfCompatiblePages.SaveSync(outputFileName, encoder);
+
+                        // Dispose the image collection.
+                        pdfCompatiblePages.ClearAndDisposeItems();
                     }
-
-                    // Save image collection to specified filename.
-                    pdfCompatiblePages.SaveSync(outputFileName, encoder);
-
-                    // Dispose the image collection.
-                    pdfCompatiblePages.ClearAndDisposeItems();
                 }
             }
-
-            // Dispose the image collection.
-            pagesForPdf.ClearAndDisposeItems();
+            finally
+            {
+                // Dispose the image collection.
+                pagesForPdf.ClearAndDisposeItems();
+            }
         }
 
         /// <summary>
@@ -669,21 +674,26 @@ namespace Telmevio.Imaging
                 return null;
             }
 
-            // Rendering at 300 dpi fixes the resolution that vector pages such as PDFs are
-            // rasterized at.
-            pages.SetRenderingSettings(new RenderingSettings(300, 300, InterpolationMode.HighQualityBicubic, SmoothingMode.None));
-            using (var encoder = new TiffEncoder(true))
+            try
             {
-                encoder.Settings.Compression = InternalImageCompression;
-                encoder.Settings.UseStrips = false;
-                encoder.Settings.SaveJpegAsGrayscale = true;
-                encoder.Settings.UseStrips = false;
+                // Rendering at 300 dpi fixes the resolution that vector pages such as PDFs are
+                // rasterized at.
+                pages.SetRenderingSettings(new RenderingSettings(300, 300, InterpolationMode.HighQualityBicubic, SmoothingMode.None));
+                using (var encoder = new TiffEncoder(true))
+                {
+                    encoder.Settings.Compression = InternalImageCompression;
+                    encoder.Settings.UseStrips = false;
+                    encoder.Settings.SaveJpegAsGrayscale = true;
+                    encoder.Settings.UseStrips = false;
 
-                pages.SaveSync(imageStream, encoder);
+                    pages.SaveSync(imageStream, encoder);
+                }
             }
-            
-            pages.ClearAndDisposeItems();
-            pages.Dispose();
+            finally
+            {
+                pages.ClearAndDisposeItems();
+                pages.Dispose();
+            }
 
             return imageStream;
         }
@@ -724,7 +734,7 @@ namespace Telmevio.Imaging
                 encoder.Settings.UseStrips = false;
 
                 // Get the output file name without its extension.
-                var fileOut = outputFileName.Substring(0, outputFileName.LastIndexOf('.'));
+                var fileOut = Path.ChangeExtension(outputFileName, null);
 
                 // Variable to give the images different filenames.
                 var page = 0;
@@ -861,106 +871,111 @@ namespace Telmevio.Imaging
 
             var pagesTmp = new ImageCollection();
             
-            // Remove the first page if it is a pageToSplit.
-            var firstPageIsRemoved = false;
-
-            // Pages collect in pagesTmp until a split point or the last page, then pagesTmp is
-            // written out and emptied. For 6 pages, split-before with pagesToSplit {0, 3},
-            // SplitDocument fires at i = 2 and i = 5, which gives pages 0-2 and 3-5.
-            for (var i = 0; i < pages.Count; i++)
+            try
             {
-                if (!IsImageValid(pages[i]))
-                    continue;
+                // Remove the first page if it is a pageToSplit.
+                var firstPageIsRemoved = false;
 
-                pagesTmp.Add(pages[i]);
-
-                // Check if the current page is a pageToSplit.
-                if (SplitDocument(splitAfterPage, i, pagesToSplit) || i == pages.Count - 1)
+                // Pages collect in pagesTmp until a split point or the last page, then pagesTmp is
+                // written out and emptied. For 6 pages, split-before with pagesToSplit {0, 3},
+                // SplitDocument fires at i = 2 and i = 5, which gives pages 0-2 and 3-5.
+                for (var i = 0; i < pages.Count; i++)
                 {
-                    if (removeSplitPage && pagesTmp.Count > 0)
+                    // An invalid page is left out, but the split check below still runs for it.
+                    if (IsImageValid(pages[i]))
+                        pagesTmp.Add(pages[i]);
+
+                    // Check if the current page is a pageToSplit.
+                    if (SplitDocument(splitAfterPage, i, pagesToSplit) || i == pages.Count - 1)
                     {
-                        // Split-before mode: the first document keeps its split page unless the
-                        // caller asked for page 0. Every later document loses its first page,
-                        // because firstPageIsRemoved is set after the first document is written.
-                        // Split-after mode: each document loses its last page, the split page,
-                        // except the final one when the caller did not ask for the last page.
-                        if (splitAfterPage ? (i < pages.Count - 1 || removeLastPage) : (firstPageIsRemoved || removeFirstPage))
+                        if (removeSplitPage && pagesTmp.Count > 0)
                         {
-                            var removeIndex = splitAfterPage ? pagesTmp.Count - 1 : 0;
-                            _Log.InfoFormat("Removing {0} page of new document", splitAfterPage ? "last" : "first");
-                            pagesTmp[removeIndex].Dispose();
-                            pagesTmp.RemoveAt(removeIndex);
-                        }
-                    }
-
-                    if (pagesTmp.Count > 0)
-                    {
-                        // Build the path where the outputfile should be saved.
-                        var splittedFileName = FileSystem.GetTemporaryFile(file.FileInfo.Extension);
-
-                        // Set we info for Get/Ungroup Command to the return value
-                        splittedFiles.Add(new TelmevioFile {Convertible = true, Path = splittedFileName});
-
-                        // Check if the file is a DWTIFF file.
-                        string originalSplittedFileName = splittedFileName;
-                        // Files with a .dwtiff extension are renamed to .tif for the save and
-                        // renamed back afterwards. This keeps the write going through a .tif path
-                        // while the caller still gets the original name.
-                        if (Path.GetExtension(splittedFileName).ToLower().Equals(".dwtiff"))
-                        {
-                            _Log.Debug("DWTIFF Extension detected. Temporarily changing extension to TIF.");
-                            splittedFileName = Path.ChangeExtension(splittedFileName, ".tif");
-
-                            File.Move(originalSplittedFileName, splittedFileName);
-                        }
-
-                        if (!DisableRendering)
-                            SetRenderingSettings(ref pagesTmp);
-
-                        // Write the new document.
-                        pagesTmp.SaveSync(splittedFileName, encoder);
-
-                        // Clean up.
-                        pagesTmp.ClearAndDisposeItems();
-
-                        // Additional cleanup for PDF-Documents.
-                        if (encoder.Name.Equals("Pdf"))
-                        {
-                            // Each split PDF has its bookmarks and structure tree cleared, then
-                            // Pack rewrites the file.
-                            using (var pdfDoc = new PdfDocument(splittedFileName))
+                            // Split-before mode: the first document keeps its split page unless the
+                            // caller asked for page 0. Every later document loses its first page,
+                            // because firstPageIsRemoved is set after the first document is written.
+                            // Split-after mode: each document loses its last page, the split page,
+                            // except the final one when the caller did not ask for the last page.
+                            if (splitAfterPage ? (i < pages.Count - 1 || removeLastPage) : (firstPageIsRemoved || removeFirstPage))
                             {
-                                if (pdfDoc.Bookmarks != null && pdfDoc.Bookmarks.Count > 0)
-                                    pdfDoc.Bookmarks.Clear();
-
-                                pdfDoc.RemoveStructureTree();
-                                pdfDoc.Pack();
+                                var removeIndex = splitAfterPage ? pagesTmp.Count - 1 : 0;
+                                _Log.InfoFormat("Removing {0} page of new document", splitAfterPage ? "last" : "first");
+                                pagesTmp[removeIndex].Dispose();
+                                pagesTmp.RemoveAt(removeIndex);
                             }
                         }
 
-                        if (!originalSplittedFileName.Equals(splittedFileName, StringComparison.InvariantCultureIgnoreCase))
+                        if (pagesTmp.Count > 0)
                         {
-                            File.Move(splittedFileName, originalSplittedFileName);
+                            // Build the path where the outputfile should be saved.
+                            var splittedFileName = FileSystem.GetTemporaryFile(file.FileInfo.Extension);
+
+                            // Set we info for Get/Ungroup Command to the return value
+                            splittedFiles.Add(new TelmevioFile {Convertible = true, Path = splittedFileName});
+
+                            // Check if the file is a DWTIFF file.
+                            string originalSplittedFileName = splittedFileName;
+                            // Files with a .dwtiff extension are renamed to .tif for the save and
+                            // renamed back afterwards. This keeps the write going through a .tif path
+                            // while the caller still gets the original name.
+                            if (Path.GetExtension(splittedFileName).ToLower().Equals(".dwtiff"))
+                            {
+                                _Log.Debug("DWTIFF Extension detected. Temporarily changing extension to TIF.");
+                                splittedFileName = Path.ChangeExtension(splittedFileName, ".tif");
+
+                                File.Move(originalSplittedFileName, splittedFileName);
+                            }
+
+                            if (!DisableRendering)
+                                SetRenderingSettings(ref pagesTmp);
+
+                            // Write the new document.
+                            pagesTmp.SaveSync(splittedFileName, encoder);
+
+                            // Clean up.
+                            pagesTmp.ClearAndDisposeItems();
+
+                            // Additional cleanup for PDF-Documents.
+                            if (encoder.Name.Equals("Pdf"))
+                            {
+                                // Each split PDF has its bookmarks and structure tree cleared, then
+                                // Pack rewrites the file.
+                                using (var pdfDoc = new PdfDocument(splittedFileName))
+                                {
+                                    if (pdfDoc.Bookmarks != null && pdfDoc.Bookmarks.Count > 0)
+                                        pdfDoc.Bookmarks.Clear();
+
+                                    pdfDoc.RemoveStructureTree();
+                                    pdfDoc.Pack();
+                                }
+                            }
+
+                            if (!originalSplittedFileName.Equals(splittedFileName, StringComparison.InvariantCultureIgnoreCase))
+                            {
+                                File.Move(splittedFileName, originalSplittedFileName);
+                            }
                         }
+                        else
+                            _Log.Warn("The current splitted document does not contain any page. The first page has been removed: " + (removeSplitPage).ToString());
+
+                        // Set even when nothing was written, so from the second document on the split
+                        // page is always removed when removeSplitPage is true.
+                        firstPageIsRemoved = true;
                     }
-                    else
-                        _Log.Warn("The current splitted document does not contain any page. The first page has been removed: " + (removeSplitPage).ToString());
-
-                    // Set even when nothing was written, so from the second document on the split
-                    // page is always removed when removeSplitPage is true.
-                    firstPageIsRemoved = true;
                 }
+
+                // The handler is attached to the static event method, so it is detached here once all
+                // documents are written.
+                if(encoder is PdfEncoder)
+                    // Unregister pdf encoder events.                        
+                    ((PdfEncoder)encoder).ImageSaving -= PdfEncoder_ImageSaving;
             }
-
-            // The handler is attached to the static event method, so it is detached here once all
-            // documents are written.
-            if(encoder is PdfEncoder)
-                // Unregister pdf encoder events.                        
-                ((PdfEncoder)encoder).ImageSaving -= PdfEncoder_ImageSaving;
-
-            // Clean up.
-            pages.ClearAndDisposeItems();
-            pagesTmp.ClearAndDisposeItems();
+            finally
+            {
+                // Clean up.
+                pages.ClearAndDisposeItems();
+                pagesTmp.ClearAndDisposeItems();
+                encoder.Dispose();
+            }
 
             // Return the file paths of splitted files.
             return splittedFiles;
@@ -1023,9 +1038,12 @@ namespace Telmevio.Imaging
                 if (pages[0].LoadingError)
                     throw new Exception("Unable to load the image: " + pages[0].LoadingErrorString);
 
-                Image bitmap = image1.GetThumbnail(size).GetAsBitmap();
+                using (VintasoftImage thumbnail = image1.GetThumbnail(size))
+                {
+                    Image bitmap = thumbnail.GetAsBitmap();
 
-                return bitmap;
+                    return bitmap;
+                }
             }
             finally
             {
@@ -1081,17 +1099,26 @@ namespace Telmevio.Imaging
 
                 Bitmap bitmap = pages[0].GetAsBitmap();
 
-                // check if there was an error during loading
-                if (pages[0].LoadingError)
+                try
                 {
-                    var loadingError = pages[0].LoadingErrorString;
+                    // check if there was an error during loading
+                    if (pages[0].LoadingError)
+                    {
+                        var loadingError = pages[0].LoadingErrorString;
 
-                    if (loadingError.Contains("Vintasoft.Imaging.Codecs.ImageFiles.Jbig2.Jbig2File"))
-                        throw new Exception("The image you are trying to load contains JBIG2 compression. Please contact your StorageRobot Partner to get information about the StorageRobot Jbig2 Module.");
+                        if (loadingError.Contains("Vintasoft.Imaging.Codecs.ImageFiles.Jbig2.Jbig2File"))
+                            throw new Exception("The image you are trying to load contains JBIG2 compression. Please contact your StorageRobot Partner to get information about the StorageRobot Jbig2 Module.");
 
-                    // Errors in font programs of PDF-Documents are ignored.
-                    if (!loadingError.StartsWith("Runtime error in fonts", StringComparison.InvariantCultureIgnoreCase))
-                        throw new Exception("Unable to load the image: " + loadingError);
+                        // Errors in font programs of PDF-Documents are ignored.
+                        if (!loadingError.StartsWith("Runtime error in fonts", StringComparison.InvariantCultureIgnoreCase))
+                            throw new Exception("Unable to load the image: " + loadingError);
+                    }
+                }
+                catch
+                {
+                    // The bitmap is not handed out, so it is released here.
+                    bitmap.Dispose();
+                    throw;
                 }
 
 

@@ -85,11 +85,11 @@ namespace Telmevio.Imaging
                 return res;
             }
 
+            PdfDocument document = null;
             try
             {
-                // The document is disposed only on the success path; if an exception is thrown
-                // inside the loop it is left to the finalizer.
-                PdfDocument document = new PdfDocument(file);
+                // The document is disposed on the success path and in the catch below.
+                document = new PdfDocument(file);
                 for (int i = 0; i < document.Pages.Count; i++)
                 {
                     StringBuilder sb = new StringBuilder();
@@ -129,7 +129,7 @@ namespace Telmevio.Imaging
                 document.ClearCache();
                 document.Dispose();
             }
-            catch { return new List<Int32>(); }
+            catch { document?.Dispose(); return new List<Int32>(); }
 
             return res;
         }
@@ -252,9 +252,10 @@ namespace Telmevio.Imaging
             // GetDocumentTagIndexData(string[]) turns that into an empty dictionary.
             if (!fi.Exists) return null;
 
+            PdfDocument document = null;
             try
             {
-                PdfDocument document = new PdfDocument(file);
+                document = new PdfDocument(file);
                 StringBuilder sb = new StringBuilder();
                 // Symbols from all pages go into a single builder, despite the "first page"
                 // summary, so a field can continue across page boundaries.
@@ -279,7 +280,7 @@ namespace Telmevio.Imaging
                 // '&', so every item returned has text.
                 return sb.ToString().Split(new[] { '&' }, StringSplitOptions.RemoveEmptyEntries);
             }
-            catch { return null; }
+            catch { document?.Dispose(); return null; }
         }
 
 
@@ -456,39 +457,44 @@ namespace Telmevio.Imaging
 
             string res = string.Empty;
 
-            using (TesseractOcr ocr = new TesseractOcr())
+            try
             {
-                // Initialize the OCR engine
-                OcrEngineSettings settings = new OcrEngineSettings(language);
-                ocr.Init(settings);
-
-                // Set RecognitionRegion
-                ocr.RecognitionRegion = new RegionOfInterest(region);
-
-                // Allow whitelistchars to be returned
-                if (!string.IsNullOrEmpty(characterWhiteList))
-                    ocr.SetVariable("tessedit_char_whitelist", characterWhiteList);
-
-                // Recognize text on the image
-                OcrPage ocrPage = ocr.Recognize(images[0]);
-
-                // Get recognized text objects.
-                OcrObject[] ocrObjects = ocrPage.GetObjects(OcrObjectType.Text);
-                //Recognized text objects
-                if (ocrObjects.Length > 0)
+                using (TesseractOcr ocr = new TesseractOcr())
                 {
-                    // All text objects are concatenated without separators, unlike the
-                    // VintasoftImage overload, which returns only the first.
-                    res = ocrObjects.Aggregate(res, (current, pageObject) => current + pageObject.Text);
+                    // Initialize the OCR engine
+                    OcrEngineSettings settings = new OcrEngineSettings(language);
+                    ocr.Init(settings);
+
+                    // Set RecognitionRegion
+                    ocr.RecognitionRegion = new RegionOfInterest(region);
+
+                    // Allow whitelistchars to be returned
+                    if (!string.IsNullOrEmpty(characterWhiteList))
+                        ocr.SetVariable("tessedit_char_whitelist", characterWhiteList);
+
+                    // Recognize text on the image
+                    OcrPage ocrPage = ocr.Recognize(images[0]);
+
+                    // Get recognized text objects.
+                    OcrObject[] ocrObjects = ocrPage.GetObjects(OcrObjectType.Text);
+                    //Recognized text objects
+                    if (ocrObjects.Length > 0)
+                    {
+                        // All text objects are concatenated without separators, unlike the
+                        // VintasoftImage overload, which returns only the first.
+                        res = ocrObjects.Aggregate(res, (current, pageObject) => current + pageObject.Text);
+                    }
+
+                    // Shutdown the OCR engine
+                    ocr.Shutdown();
+
                 }
-
-                // Shutdown the OCR engine
-                ocr.Shutdown();
-
             }
-
-            // Dispose loaded images.
-            images.ClearAndDisposeItems();
+            finally
+            {
+                // Dispose loaded images.
+                images.ClearAndDisposeItems();
+            }
 
             return res;
         }
@@ -508,12 +514,15 @@ namespace Telmevio.Imaging
                 Converter.SetRenderingSettings(ref images);
 
             var retVal = new Dictionary<string, TelmevioOcr>(regions.Count);
+            // No regions, no results.
+            if (regions.Count == 0)
+                return retVal;
+
             var recognitionRegions = new List<RecognitionRegion>(regions.Count);
             foreach (var region in regions.Values)
             {
                 // Each region becomes a bounding box with its own language. The engine itself is
-                // configured with the language of the first region; an empty dictionary makes
-                // First() throw.
+                // configured with the language of the first region.
                 recognitionRegions.Add(new RecognitionRegion(new RegionOfInterest(region.Region.GetBoundingBox()), region.Language));
             }
 
@@ -571,6 +580,10 @@ namespace Telmevio.Imaging
         {
             if (!Converter.DisableRendering)
                 Converter.SetRenderingSettings(ref image);
+
+            // No regions, nothing to update.
+            if (regions.Count == 0)
+                return;
 
             var recognitionRegions = new List<RecognitionRegion>(regions.Count);
             foreach (var region in regions.Values)

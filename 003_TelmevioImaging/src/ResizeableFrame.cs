@@ -226,7 +226,13 @@ namespace Telmevio.Imaging
       // are drawn whole.
       g.SetClip(_rect);
       if (!String.IsNullOrEmpty(Text))
-        g.DrawString(Text, new Font("Arial", _fontSize), new SolidBrush(_textColor), _rect.X + 5, _rect.Y + 5);
+      {
+        using (Font f = new Font("Arial", _fontSize))
+        using (Brush b = new SolidBrush(_textColor))
+        {
+          g.DrawString(Text, f, b, _rect.X + 5, _rect.Y + 5);
+        }
+      }
       g.ResetClip();
 
       if (_showNodes)
