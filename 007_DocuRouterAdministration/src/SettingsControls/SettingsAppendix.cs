@@ -65,7 +65,7 @@ namespace DocuRouter.Administration.SettingsControls
             if (radioAppendixFileSystem.Checked)
             {
                 listSelectedFiles.Items.Clear();
-                listSelectedFiles.Items.AddRange(CurrentConfiguration.AppendixFiles.Split(';'));
+                listSelectedFiles.Items.AddRange(CurrentConfiguration.AppendixFiles.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries));
             }
             _placeholders = GetPlaceholders();
             //fill in extended tag property to search control to follow placeholders

@@ -104,9 +104,10 @@ namespace DocuRouter.Administration.SettingsControls
 
         private void chkWindowsAuthentication_CheckedChanged(object sender, EventArgs e)
         {
-            // The credential fields are shown only while Windows authentication is unchecked.
+            // The credential fields are shown only while Windows authentication is unchecked; it
+            // needs no credentials, so they are cleared when it is checked.
             groupDocuwareCredentials.Visible = !chkWindowsAuthentication.Checked;
-            if (!chkWindowsAuthentication.Checked)
+            if (chkWindowsAuthentication.Checked)
             {
                 CurrentConfiguration.DocuwareUserName = string.Empty;
                 CurrentConfiguration.DocuwarePassword = string.Empty;

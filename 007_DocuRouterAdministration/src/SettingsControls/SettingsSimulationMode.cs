@@ -42,6 +42,8 @@ namespace DocuRouter.Administration.SettingsControls
             txtSimulationRecipient.TextChanged += Control_Changed;
             txtSimulationSubjectPrefix.TextChanged += Control_Changed;
             txtSimulationBodyPrefix.TextChanged += Control_Changed;
+            checkSimulationLimited.CheckedChanged += Control_Changed;
+            txtSimulationLimitCount.ValueChanged += Control_Changed;
         }
 
 

@@ -86,6 +86,8 @@ namespace DocuRouter.Administration.SettingsControls
             // captures this list.
             _placeholders = GetPlaceholders(true, true);
 
+            // Removed first, so a repeated load keeps one subscription.
+            gridVariables.PropertyValueChanged -= OnPropertyValueChanged;
             gridVariables.PropertyValueChanged += OnPropertyValueChanged;
             gridVariables.ShowCustomProperties = true;
             gridVariables.ToolbarVisible = false;
@@ -201,6 +203,7 @@ namespace DocuRouter.Administration.SettingsControls
             // Every edit clears the error lock; ValidateInput sets it again only when validation
             // fails.
             OnLockOnError(false);
+            IsDirty = true;
 
             // A new datasource value is a new object, so the editor attribute has to be attached
             // to it again.
@@ -216,8 +219,13 @@ namespace DocuRouter.Administration.SettingsControls
             {
                 DialogResult result = MessageBox.Show("You are changing the variable type. This will reset the datasource. Do you really want to proceed?", DisplayName, MessageBoxButtons.YesNo, MessageBoxIcon.Question);
 
+                // The grid takes the variable's type back, since the datasource stays.
                 if (result == DialogResult.No)
+                {
+                    gridVariables.Item[gridVariables.Item.IndexOf(args.ChangedItem.Parent.Label, "Type")].Value = CurrentConfiguration.GetVariable(args.ChangedItem.Parent.Label).VariableType;
+                    gridVariables.Refresh();
                     return;
+                }
 
                 // Finds the "Datasource" row in the same category as the edited "Type" row.
                 int parentIndex = gridVariables.Item.IndexOf(args.ChangedItem.Parent.Label, "Datasource");
@@ -288,16 +296,14 @@ namespace DocuRouter.Administration.SettingsControls
                     }
                 }
 
-                if (_docuwareFields == null)
-                    return placeholders;
-
-                foreach (DocuwareField variable in _docuwareFields)
-                    placeholders.Add(new Placeholder
-                                     {
-                                         Category = "File Cabinet Field",
-                                         Name = "DW:" + variable.DatabaseName,
-                                         Value = ""
-                                     });
+                if (_docuwareFields != null)
+                    foreach (DocuwareField variable in _docuwareFields)
+                        placeholders.Add(new Placeholder
+                                         {
+                                             Category = "File Cabinet Field",
+                                             Name = "DW:" + variable.DatabaseName,
+                                             Value = ""
+                                         });
             }
 
             bool addAppendix = true;
@@ -382,6 +388,10 @@ namespace DocuRouter.Administration.SettingsControls
                 variable.Value = properties["Datasource"].Value;
                 variable.DefaultValue = (string)properties["Default value"].Value;
 
+                // A renamed variable takes its rows along to a category of the new name.
+                foreach (CustomProperty property in properties.Values)
+                    property.Category = variable.Name;
+
                 if (createNew)
                 {
                     variable.IsInternal = false;
@@ -393,10 +403,11 @@ namespace DocuRouter.Administration.SettingsControls
             // Variables whose category is gone from the grid are flagged IsDeleted, not removed
             // from the list. Internal ones are never flagged, since they never appear in the grid.
             for (int i = 0; i < CurrentConfiguration.Variables.Count; i++)
-                if (!variableNames.Contains(CurrentConfiguration.Variables[i].Name))
+                if (!gridVariables.Item.GetCategories().Contains(CurrentConfiguration.Variables[i].Name))
                     if (!CurrentConfiguration.Variables[i].IsInternal)
                         CurrentConfiguration.Variables[i].IsDeleted = true;
 
+            gridVariables.Refresh();
             CurrentConfiguration.SaveConfiguration();
             IsDirty = false;
         }
@@ -502,6 +513,7 @@ namespace DocuRouter.Administration.SettingsControls
 
             gridVariables.Refresh();
             txtNewVariableName.Clear();
+            IsDirty = true;
         }
 
         private void gridVariables_MouseClick(object sender, MouseEventArgs e)
@@ -514,9 +526,9 @@ namespace DocuRouter.Administration.SettingsControls
 
             // Both a property row and a category row lead to their variable; any other selection
             // shows no menu.
-            if (result.GridItemType == GridItemType.Property)
+            if (result?.GridItemType == GridItemType.Property)
                 categoryName = result.Parent.Label;
-            else if (result.GridItemType == GridItemType.Category)
+            else if (result?.GridItemType == GridItemType.Category)
                 categoryName = result.Label;
 
             if (string.IsNullOrEmpty(categoryName))
@@ -544,6 +556,7 @@ namespace DocuRouter.Administration.SettingsControls
             // category is missing.
             gridVariables.Item.RemoveByCategory(categoryName);
             gridVariables.Refresh();
+            IsDirty = true;
         }
     }
 }

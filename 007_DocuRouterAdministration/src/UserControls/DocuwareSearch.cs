@@ -188,7 +188,7 @@ namespace DocuRouter.Administration.UserControls
             {
                 foreach (CustomProperty item in gridFields.Item)
                 {
-                    if (item.Tag != null && (string)item.Tag == "SearchModeOperator")
+                    if (item.Tag is string && (string)item.Tag == "SearchModeOperator")
                         return (SearchMode)item.Value;
                 }
                 return SearchMode.Auto;
@@ -243,7 +243,7 @@ namespace DocuRouter.Administration.UserControls
             {
                 if (tsComboFileCabinets.ComboBox == null)
                     return Guid.Empty;
-                return (Guid)tsComboFileCabinets.ComboBox.SelectedValue;
+                return (Guid)(tsComboFileCabinets.ComboBox.SelectedValue ?? Guid.Empty);
             }
             set
             {

@@ -10,6 +10,7 @@ using System.Windows.Forms;
 using System.Xml.Linq;
 using DocuRouter.Administration;
 using DocuRouter.Administration.SettingsControls;
+using DocuRouter.Administration.UserControls;
 using Telmevio.Common;
 using Telmevio.Configuration;
 using Telmevio.Configuration.SettingTypes;
@@ -217,7 +218,17 @@ namespace Telmevio.Tests.Admin
         public void A3_DocuwareAccessIsSavedAndABlankServerTakesTheDefaults()
         {
             Choose("Invoices");
-            Find<TextBox>(Page<SettingsDocuware>(), "txtUsername").Text = "clerk";
+            var page = Page<SettingsDocuware>();
+            // Windows authentication keeps no credentials (saved from another page, since the hidden boxes
+            // write theirs back); unchecked again, the ones entered are kept.
+            var windows = Find<CheckBox>(page, "chkWindowsAuthentication");
+            windows.Checked = true;
+            Page<SettingsPdfConversion>();
+            Save();
+            Assert.Equal("", Saved("Invoices").DocuwarePassword);
+            Page<SettingsDocuware>();
+            windows.Checked = false;
+            Find<TextBox>(page, "txtUsername").Text = "clerk";
             Save();
             Assert.Equal("clerk", Saved("Invoices").DocuwareUserName);
 
@@ -246,7 +257,10 @@ namespace Telmevio.Tests.Admin
         public void A5_ValuesToWriteBackAreSaved()
         {
             Choose("Invoices");
-            SetField(Page<SettingsUpdateDocuware>(), "STATUS", "{EmailHasBeenSent}");
+            var page = Page<SettingsUpdateDocuware>();
+            SetField(page, "STATUS", "{EmailHasBeenSent}");
+            // Without an operator row the default one is read.
+            Assert.Equal(SearchMode.Auto, ((DocuwareSearch)Field(page, "dws")).SearchModeOperator);
             Save();
 
             Assert.Equal("{EmailHasBeenSent}", Saved("Invoices").GetMetadataUpdateData()["STATUS"].FieldValue);
@@ -265,6 +279,9 @@ namespace Telmevio.Tests.Admin
 
             Find<RadioButton>(page, "radioAppendixFileCabinet").Checked = true;
             Pump();
+            // Saved before a search dialog is chosen.
+            Save();
+            Assert.True(Saved("Invoices").AppendixFilesFromFileCabinet);
             var dialogs = (ToolStripComboBox)Find<ToolStrip>(page, "toolStrip1").Items["tsComboFileCabinets"];
             dialogs.SelectedIndex = 0;
             Pump();
@@ -321,7 +338,13 @@ namespace Telmevio.Tests.Admin
             Find<TextBox>(page, "txtSimulationSubjectPrefix").Text = "[TEST] ";
             Save();
             Assert.Equal("", errors.GetError(recipient));
+            // The limit alone makes the page dirty.
+            Find<CheckBox>(page, "checkSimulationLimited").Checked = true;
+            Assert.True(page.IsDirty);
+            Find<NumericUpDown>(page, "txtSimulationLimitCount").Value = 5;
+            Save();
             MailRobotConfiguration saved = Saved("Invoices");
+            Assert.Equal(5, saved.TestmodeLimit);
             Assert.True(saved.IsTestmode);
             Assert.Equal("test@example.com", saved.TestmodeRecipient);
             Assert.Equal("[TEST] ", saved.TestmodeSubjectPrefix);
@@ -336,30 +359,57 @@ namespace Telmevio.Tests.Admin
             Find<TextBox>(page, "txtNewVariableName").Text = "Account";
             Find<Button>(page, "btnAddNewVariable").PerformClick();
             Pump();
+            Assert.True(page.IsDirty);
+            // Refused, the new type goes back, since the datasource stays.
+            using (Answer("No"))
+                Edit(grid, "Account", "Type", SettingsType.Sql);
+            Save();
+            Assert.Equal(SettingsType.Simple, Saved("Invoices").GetVariable("Account").VariableType);
             using (Answer("Yes"))
                 Edit(grid, "Account", "Type", SettingsType.Sql);
             Save();
             Assert.IsType<SqlType>(Saved("Invoices").GetVariable("Account").Value);
 
-            // "Account" sorts first, so its category is the grid's first row.
+            // Renamed, the variable is saved under its new name.
+            Edit(grid, "Account", "Name", "Accounts");
+            Save();
+            Assert.IsType<SqlType>(Saved("Invoices").GetVariable("Accounts")?.Value);
+
+            // "Accounts" sorts first, so its category is the grid's first row.
             Point first = grid.GetChildAtPoint(new Point(40, 40)).PointToScreen(new Point(60, 8));
             // Mono's property grid opens its own Reset/Description menu as well and waits in it; a click
             // elsewhere closes it.
             Point elsewhere = _form.PointToScreen(new Point(20, _form.ClientSize.Height - 60));
-            var escape = new Timer { Interval = 500 };
-            escape.Tick += (sender, args) => Process.Start("xdotool", "mousemove " + elsewhere.X + " " + elsewhere.Y + " click 1").WaitForExit();
-            escape.Start();
-            Process.Start("xdotool", "mousemove " + first.X + " " + first.Y + " click 3").WaitForExit();
-            Pump(30);
-            escape.Dispose();
             var menu = (ContextMenuStrip)Field(page, "contextGridVariables");
+            void RightClick()
+            {
+                var escape = new Timer { Interval = 500 };
+                escape.Tick += (sender, args) => Process.Start("xdotool", "mousemove " + elsewhere.X + " " + elsewhere.Y + " click 1").WaitForExit();
+                escape.Start();
+                Process.Start("xdotool", "mousemove " + first.X + " " + first.Y + " click 3").WaitForExit();
+                Pump(30);
+                escape.Dispose();
+            }
+            RightClick();
             Assert.True(menu.Visible);
             using (Answer("Yes"))
                 menu.Items["tsmiDeleteVariable"].PerformClick();
             Save();
 
-            Assert.Null(Saved("Invoices").GetVariable("Account"));
+            Assert.Null(Saved("Invoices").GetVariable("Accounts"));
             Assert.NotNull(Saved("Invoices").GetVariable("Subject"));
+
+            // With every variable deleted nothing is selected, and a right-click shows no menu.
+            foreach (string name in grid.Item.GetCategories())
+                using (Answer("Yes"))
+                {
+                    menu.Items["tsmiDeleteVariable"].Tag = name;
+                    menu.Items["tsmiDeleteVariable"].PerformClick();
+                }
+            Pump();
+            Assert.Null(grid.SelectedGridItem);
+            RightClick();
+            Assert.False(menu.Visible);
         }
 
         [Fact]
@@ -377,6 +427,19 @@ namespace Telmevio.Tests.Admin
 
             Edit(grid, "Subject", "Datasource", "Invoice {Filename}");
             Assert.True(Find<TreeView>(_form, "treePages").Enabled);
+
+            // Without a file cabinet the editors still offer the variables.
+            Choose("Blank");
+            grid = Find<PropertyGridEx>(Page<SettingsVariables>(), "gridVariables");
+            grid.SelectedGridItem = Row(grid, "Subject", "Datasource");
+            Pump();
+            int offered = 0;
+            UIEditorsTests.OpenEditor(grid, editor =>
+            {
+                offered = UIEditorsTests.Picker(editor).FindPlaceholder("Recipient").Length;
+                UIEditorsTests.Ok(editor);
+            });
+            Assert.Equal(1, offered);
         }
 
         [Fact]
