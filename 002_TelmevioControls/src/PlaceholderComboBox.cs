@@ -145,11 +145,14 @@ namespace Telmevio.Controls
 		void InitPopupControl()
 		{
             // A width of 0 means "not set yet", so the editor's current width is used. _popupSize
-            // carries the last size over to a rebuilt popup.
+            // carries the last size over to a rebuilt popup, and the image list moves over from the
+            // popup it replaces, which is then disposed.
             if (_popupSize.Width == 0)
                 _popupSize.Width = Width;
-			_popup = new PlaceholderComboBoxPopup(Properties.Placeholders){Size = _popupSize};
+			PlaceholderComboBoxPopup oldPopup = _popup;
+			_popup = new PlaceholderComboBoxPopup(Properties.Placeholders){Size = _popupSize, ImageList = oldPopup?.ImageList};
 			this.Properties.PopupControl = _popup;
+			oldPopup?.Dispose();
 		}
 
 		/// <summary>

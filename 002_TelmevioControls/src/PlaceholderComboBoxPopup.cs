@@ -31,6 +31,8 @@ namespace Telmevio.Controls
 			_placeholders = placeholderInfoCollection;
 			InitializeComponent();
 			_treeList.DoubleClick += TreeListOnDoubleClick;
+			_treeList.GetStateImage += TreeListOnGetStateImage;
+			_treeList.GetSelectImage += TreeListOnGetSelectImage;
 
 			_treeList.DataSource = _placeholders;
 		}

@@ -130,7 +130,9 @@ namespace Telmevio.Controls
 		}
 		public void AddCategory(string name, int imageIndex)
 		{
-			AddPlaceholder(name, "", "", imageIndex);
+			// Only the category is created: AddPlaceholder would also add a placeholder without a name.
+			if (GetCategory(name) == null)
+				Placeholders.Add(new PlaceholderInfo(name, "", false, imageIndex));
 		}
 	    /// <summary>
 	    /// Only top-level categories are searched, and the first match wins.

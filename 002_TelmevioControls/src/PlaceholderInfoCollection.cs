@@ -10,12 +10,13 @@ namespace Telmevio.Controls
 	public class PlaceholderInfoCollection : BindingList<PlaceholderInfo>, TreeList.IVirtualTreeListData
 	{
 		/// <summary>
-		/// Virtual tree mode: a node's children are its own Placeholders collection.
+		/// Virtual tree mode: a node's children are its own Placeholders collection. The roots are
+		/// asked for with the collection itself as the node, and they are its items.
 		/// </summary>
 		public void VirtualTreeGetChildNodes(VirtualTreeGetChildNodesInfo info)
 		{
 			PlaceholderInfo p = info.Node as PlaceholderInfo;
-			info.Children = p.Placeholders;
+			info.Children = p != null ? p.Placeholders : this;
 		}
 
 		public void VirtualTreeGetCellValue(VirtualTreeGetCellValueInfo info)

@@ -122,9 +122,11 @@ namespace Telmevio.Controls
             // Refresh after durations are filled in.
             RefreshTextboxes();
 
-            // Defaults are the minute interval and the local system account.
+            // Defaults are the minute interval and the local system account. The user fields
+            // follow the account option from the start, so they open disabled.
             checkInterval.Checked = true;
             checkAccountLocalSystem.Checked = true;
+            checkAccountUser_CheckedChanged(checkAccountUser, EventArgs.Empty);
         }
         public TaskSchedulerDialog(string configurationName)
             : this()

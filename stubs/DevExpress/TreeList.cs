@@ -1,6 +1,7 @@
 // Stand-in for DevExpress.XtraTreeList (TreeList in virtual mode, its columns, nodes, hit test and view info;
 // DevExpress WinForms, not served), drawn on a System.Windows.Forms.Control. The roots are the items of
-// DataSource; a node's children and cell texts come from DataSource as TreeList.IVirtualTreeListData.
+// DataSource; a node's children and cell texts come from DataSource as TreeList.IVirtualTreeListData; a row's
+// state image is the StateImageList image whose index GetStateImage gives.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -122,6 +123,16 @@ namespace DevExpress.XtraTreeList
         /// <summary>The image index to draw.</summary>
         public int NodeImageIndex { get; set; }
     }
+
+    /// <summary>
+    /// Handles the state image request of a node.
+    /// </summary>
+    public delegate void GetStateImageEventHandler(object sender, GetStateImageEventArgs e);
+
+    /// <summary>
+    /// Handles the select image request of a node.
+    /// </summary>
+    public delegate void GetSelectImageEventHandler(object sender, GetSelectImageEventArgs e);
 
     /// <summary>
     /// Layout of the tree.
@@ -252,9 +263,19 @@ namespace DevExpress.XtraTreeList
         }
 
         /// <summary>
-        /// The images for node states (kept for the caller).
+        /// The images for node states (an ImageCollection), drawn before a row's first cell.
         /// </summary>
         public object StateImageList { get; set; }
+
+        /// <summary>
+        /// Asks for the index of a row's state image before the row is drawn; -1, the default, draws none.
+        /// </summary>
+        public event GetStateImageEventHandler GetStateImage;
+
+        /// <summary>
+        /// Asks for the index of a row's select image (the stand-in has no select image list and draws none).
+        /// </summary>
+        public event GetSelectImageEventHandler GetSelectImage;
 
         /// <summary>
         /// Tree line style.
@@ -495,6 +516,15 @@ namespace DevExpress.XtraTreeList
                         left += (node.Level + 1) * Indent;
                         if (node.HasChildren)
                             DrawExpandBox(g, new Rectangle(node.Level * Indent + 3, bounds.Y + (RowHeight - 9) / 2, 9, 9), node.Expanded);
+                        GetSelectImage?.Invoke(this, new GetSelectImageEventArgs { Node = node, NodeImageIndex = -1 });
+                        GetStateImageEventArgs state = new GetStateImageEventArgs { Node = node, NodeImageIndex = -1 };
+                        GetStateImage?.Invoke(this, state);
+                        List<Image> images = (StateImageList as DevExpress.Utils.ImageCollection)?.Images;
+                        if (images != null && state.NodeImageIndex >= 0 && state.NodeImageIndex < images.Count)
+                        {
+                            g.DrawImage(images[state.NodeImageIndex], left, bounds.Y + (RowHeight - Indent) / 2, Indent, Indent);
+                            left += Indent + 2;
+                        }
                     }
                     Rectangle cell = new Rectangle(left, bounds.Y, lefts[i + 1] - left, RowHeight);
                     TextRenderer.DrawText(g, GetCellText(node, columns[i]), Font, cell, textColor,

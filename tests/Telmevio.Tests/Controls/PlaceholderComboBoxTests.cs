@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using DevExpress.XtraTreeList;
 using Telmevio.Common;
@@ -16,7 +17,12 @@ namespace Telmevio.Tests.Controls
         public void PickingAPlaceholderInTheInternalEditorInsertsItsTokenAtTheCaret()
         {
             PlaceholderComboBox editor = new PlaceholderComboBox { Location = new Point(10, 10), Width = 300, UseInternalTexteditor = true };
-            editor.AddPlaceholder("Document", "Date", "2024-01-01");
+            Bitmap red = new Bitmap(16, 16);
+            using (Graphics g = Graphics.FromImage(red))
+                g.Clear(Color.Red);
+            editor.ImageList = new DevExpress.Utils.ImageCollection();
+            editor.ImageList.Images.Add(red);
+            editor.AddPlaceholder("Document", "Date", "2024-01-01", 0);
             editor.AddPlaceholder("Document", "Number", "4711");
             using (Form form = Ui.ShowForm(editor))
             {
@@ -24,6 +30,15 @@ namespace Telmevio.Tests.Controls
                 editor.Text = "abcd";
                 editor.SelectionStart = 2;
                 TreeList tree = Ui.OpenPopup(editor);
+
+                // The category shows its image, set before focus entered the editor.
+                Rectangle category = tree.ViewInfo.RowsInfo[tree.GetNodeByVisibleIndex(0)].Bounds;
+                using (Bitmap shot = new Bitmap(tree.Width, tree.Height))
+                {
+                    tree.DrawToBitmap(shot, new Rectangle(Point.Empty, tree.Size));
+                    Assert.Contains(Enumerable.Range(category.Left, category.Width),
+                                    x => shot.GetPixel(x, category.Top + category.Height / 2).ToArgb() == Color.Red.ToArgb());
+                }
 
                 // A double-click on a category only expands it: nothing is chosen and the popup stays open.
                 Ui.DoubleClickRow(tree, 0);
@@ -67,7 +82,7 @@ namespace Telmevio.Tests.Controls
         }
 
         [Fact]
-        public void FindPlaceholderSearchesAllCategoriesIgnoringCaseAndRemoveCategoryDropsItsPlaceholders()
+        public void FindPlaceholderSearchesAllCategoriesIgnoringCaseAndCategoriesAreRemovedAndAddedEmpty()
         {
             using (PlaceholderComboBox editor = new PlaceholderComboBox())
             {
@@ -79,7 +94,18 @@ namespace Telmevio.Tests.Controls
                 editor.RemoveCategory("mail");
                 Assert.Equal(new[] { "1" }, editor.FindPlaceholder("date").Select(p => p.Value));
                 Assert.Empty(editor.FindPlaceholder("Number"));
+
+                editor.Properties.AddCategory("Mail", 0);
+                Assert.Equal(0, editor.Properties.GetCategory("mail").ImageIndex);
+                Assert.Empty(editor.FindPlaceholder(""));
             }
+
+            // A tree list asks for the roots with the collection itself as the node.
+            PlaceholderInfoCollection roots = new PlaceholderInfoCollection { new PlaceholderInfo("Document", "", false, -1) };
+            VirtualTreeGetChildNodesInfo info = (VirtualTreeGetChildNodesInfo)Activator.CreateInstance(typeof(VirtualTreeGetChildNodesInfo),
+                BindingFlags.Instance | BindingFlags.NonPublic, null, new object[] { roots }, null);
+            ((TreeList.IVirtualTreeListData)roots).VirtualTreeGetChildNodes(info);
+            Assert.Same(roots, info.Children);
         }
     }
 }

@@ -27,7 +27,7 @@ namespace Telmevio.Tests.Controls
         }
 
         [Fact]
-        public void RegistersADailyThenAnIntervalTaskForOneConfigurationUnderAUserAccount()
+        public void RegistersADailyThenAnIntervalTaskForOneConfigurationUnderAUserAccountThenUnderLocalSystem()
         {
             using (TaskSchedulerDialog dialog = Open())
             {
@@ -65,6 +65,25 @@ namespace Telmevio.Tests.Controls
             XElement repetition = ReadOnlyTask().Descendants(Ns + "Repetition").Single();
             Assert.Equal("PT15M", (string)repetition.Element(Ns + "Interval"));
             Assert.Equal("PT8H", (string)repetition.Element(Ns + "Duration"));
+
+            // With Local System chosen, a name and password typed at the user fields don't reach the task.
+            using (TaskSchedulerDialog dialog = Open())
+            {
+                Ui.Click(Get<CheckEdit>(dialog, "checkAccountLocalSystem"), new System.Drawing.Point(6, 9));
+                foreach (string field in new[] { "txtUserName", "txtUserPassword" })
+                {
+                    Ui.Click(Get<TextEdit>(dialog, field), new System.Drawing.Point(10, 10));
+                    Ui.PumpUntil(() => false, 200);
+                    using (System.Diagnostics.Process xdotool = System.Diagnostics.Process.Start("xdotool", "type bob"))
+                        xdotool.WaitForExit();
+                    Ui.PumpUntil(() => false, 200);
+                }
+                Get<SimpleButton>(dialog, "btnOk").PerformClick();
+                Assert.Equal(DialogResult.OK, dialog.DialogResult);
+            }
+            XElement system = ReadOnlyTask();
+            Assert.Equal("SYSTEM", (string)system.Descendants(Ns + "UserId").Single());
+            Assert.Equal("ServiceAccount", (string)system.Descendants(Ns + "LogonType").Single());
         }
 
         [Fact]
