@@ -402,8 +402,10 @@ namespace DocuRouter.Administration.SettingsControls
 
             // Variables whose category is gone from the grid are flagged IsDeleted, not removed
             // from the list. Internal ones are never flagged, since they never appear in the grid.
+            // The categories are read again, since renamed variables have moved to new ones.
+            variableNames = gridVariables.Item.GetCategories();
             for (int i = 0; i < CurrentConfiguration.Variables.Count; i++)
-                if (!gridVariables.Item.GetCategories().Contains(CurrentConfiguration.Variables[i].Name))
+                if (!variableNames.Contains(CurrentConfiguration.Variables[i].Name))
                     if (!CurrentConfiguration.Variables[i].IsInternal)
                         CurrentConfiguration.Variables[i].IsDeleted = true;
 
