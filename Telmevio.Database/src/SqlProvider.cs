@@ -171,10 +171,10 @@ namespace Telmevio.Database
                 // return not empty table
                 if (reader.HasRows || returnEmptyTable)
                 {
-                    DataTable row = new DataTable();
-                    row.Load(reader);
+                    DataTable table = new DataTable();
+                    table.Load(reader);
 
-                    return row;
+                    return table;
                 }
                 else
                     return null;
