@@ -187,7 +187,7 @@ namespace Telmevio.Controls
         #region Overrides
         public override string EditorTypeName
 		{
-			get { return "PlaceholderComboBox"; }
+			get { return PlaceholderComboBoxRepositoryItem.EditorName; }
 		}
 
 		/// <summary>
