@@ -9,7 +9,7 @@ using DevExpress.XtraTreeList.Columns;
 namespace Telmevio.Controls
 {
 	/// <summary>
-	/// Render Popup for COdePlaceholderBox
+	/// Render Popup for PlaceholderComboBox
 	/// </summary>
 	public class PlaceholderComboBoxPopup : PopupContainerControl
 	{
