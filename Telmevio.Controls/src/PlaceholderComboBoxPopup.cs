@@ -62,8 +62,7 @@ namespace Telmevio.Controls
 			var hitInfo = _treeList.CalcHitInfo(PointToClient(point));
 			if (hitInfo.Node != null)
 			{
-				var data = _treeList.GetDataRecordByNode(hitInfo.Node);
-				var ph = data as PlaceholderInfo;
+				var ph = _treeList.GetDataRecordByNode(hitInfo.Node) as PlaceholderInfo;
 				// Categories cannot be chosen; only placeholders raise PlaceholderSelected.
 				if(ph.IsCategory)
 					return;
@@ -156,8 +155,6 @@ namespace Telmevio.Controls
                     newHeight += nodeInfo.Bounds.Height;
             }
             newHeight += _treeList.ViewInfo.ViewRects.ColumnPanel.Height + variance;
-            var newClientSize = this.ClientSize;
-            newClientSize.Height = newHeight;
             // Example: five 20-pixel rows, a 22-pixel header and 4 pixels of border give 126, so
             // the popup height is 156.
             Height = newHeight + 30;
