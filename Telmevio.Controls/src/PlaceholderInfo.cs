@@ -102,9 +102,8 @@ namespace Telmevio.Controls
 		    // Without an owner there is no list to notify.
 		    if (_owner == null)
 		        return;
-            int i = _owner.IndexOf(this);
 			// Makes the owning binding list raise a reset for this row so bound views redraw it.
-			_owner.ResetItem(i);
+			_owner.ResetItem(_owner.IndexOf(this));
 		}
 		
 		private  PlaceholderInfoCollection _owner;
