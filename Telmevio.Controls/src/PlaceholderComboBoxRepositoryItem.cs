@@ -165,9 +165,9 @@ namespace Telmevio.Controls
 			// Copies references to the same PlaceholderInfo objects, so both items share them.
 			// Items of other types only get the base settings.
 			Placeholders.Clear();
-			PlaceholderComboBoxRepositoryItem editor = item as PlaceholderComboBoxRepositoryItem;
-			for (int i = 0; i < editor.Placeholders.Count; i++)
-				Placeholders.Add(editor.Placeholders[i]);
+			PlaceholderComboBoxRepositoryItem source = item as PlaceholderComboBoxRepositoryItem;
+			for (int i = 0; i < source.Placeholders.Count; i++)
+				Placeholders.Add(source.Placeholders[i]);
 		}
 	}
 }
