@@ -78,8 +78,6 @@ namespace Telmevio.DocuRouter.Common
 
         private string GetVariableValue(string name)
         {
-            string value = string.Empty;
-
             if (_variables.ContainsKey(name))
                 return _variables[name];
             else
@@ -95,13 +93,9 @@ namespace Telmevio.DocuRouter.Common
 
         private void ReplaceMetadataCollectionPlaceholders(ref MetadataCollection metadataCollection)
         {
-            foreach (Metadata keyValue in metadataCollection)
+            foreach (Metadata field in metadataCollection)
             {
-                var fieldValue = keyValue.FieldValue;
-
-                fieldValue = ReplacePlaceholders(fieldValue, _variables);
-
-                keyValue.FieldValue = fieldValue;
+                field.FieldValue = ReplacePlaceholders(field.FieldValue, _variables);
             }
         }
 
@@ -215,7 +209,7 @@ namespace Telmevio.DocuRouter.Common
                             {
                                 switch (variable.VariableType)
                                 {
-                                    case SettingsType.@Sql:
+                                    case SettingsType.Sql:
                                         {
                                             _Log.DebugFormat("Set placeholders in Sql Variable: \"{0}\" Value: \"{1}\"",
                                                              variable.Name,
