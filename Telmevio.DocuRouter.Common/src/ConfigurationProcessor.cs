@@ -290,7 +290,7 @@ namespace Telmevio.DocuRouter.Common
 
                         var shouldSendMail = !string.IsNullOrWhiteSpace(GetVariableValue("SendByEmailAllowed"));
 
-                        var documentPath = new List<TelmevioFile>();
+                        var appendixFiles = new List<TelmevioFile>();
 
                         #region Process Appendix
 
@@ -300,8 +300,8 @@ namespace Telmevio.DocuRouter.Common
 
                             // Prepare appendix search
                             Guid fileCabinet;
-                            SearchMode mode2;
-                            var appendixSearchCriteria = configuration.GetAppendixSearchCriteria(out fileCabinet, out mode2);
+                            SearchMode appendixSearchMode;
+                            var appendixSearchCriteria = configuration.GetAppendixSearchCriteria(out fileCabinet, out appendixSearchMode);
 
                             if (appendixSearchCriteria != null)
                             {
@@ -314,7 +314,7 @@ namespace Telmevio.DocuRouter.Common
                                 ReplaceMetadataCollectionPlaceholders(ref appendixSearchCriteria);
 
                                 // Execute search
-                                var attachmentDocuments = _dms.SearchFileCabinet(fileCabinet, appendixSearchCriteria, mode2);
+                                var attachmentDocuments = _dms.SearchFileCabinet(fileCabinet, appendixSearchCriteria, appendixSearchMode);
 
                                 var attachmentResultPath = FileSystem.GetUniqueTemporaryDirectory(true);
 
@@ -357,7 +357,7 @@ namespace Telmevio.DocuRouter.Common
                                     if (configuration.SendAttachmentAsOriginal)
                                     {
                                         var originalAttachmentDocuments = _dms.ExportDocument(fileCabinet, attachmentDocument.DocumentId, null);
-                                        documentPath.AddRange(originalAttachmentDocuments);
+                                        appendixFiles.AddRange(originalAttachmentDocuments);
 
                                         foreach (var attachmentPath in originalAttachmentDocuments)
                                             appendixFilenames.Add((string)attachmentPath,
@@ -368,7 +368,7 @@ namespace Telmevio.DocuRouter.Common
                                         appendixFilenames.Add(resultDocument,
                                             FileSystem.RemoveInvalidChars(GetVariableValue("AppendixFilename") ?? string.Empty));
 
-                                        documentPath.Add(resultDocument);
+                                        appendixFiles.Add(resultDocument);
                                     }
 
                                     // Restore variables
@@ -379,7 +379,7 @@ namespace Telmevio.DocuRouter.Common
                                 if (!GetVariableValue("AppendixFilename").Contains("DWA:"))
                                 {
                                     _Log.Info("Processing attachments with static name");
-                                    FileSystem.NormalizeFiles(ref documentPath,
+                                    FileSystem.NormalizeFiles(ref appendixFiles,
                                                           FileSystem.RemoveInvalidChars(GetVariableValue("AppendixFilename") ?? string.Empty),
                                                           RenameOption.Increment);
                                 }
@@ -410,8 +410,8 @@ namespace Telmevio.DocuRouter.Common
                                             File.Delete(file);
                                     }
 
-                                    var finalDocumentPath = new List<TelmevioFile>(documentPath.Count);
-                                    foreach (TelmevioFile sourceFile in documentPath)
+                                    var finalAppendixFiles = new List<TelmevioFile>(appendixFiles.Count);
+                                    foreach (TelmevioFile sourceFile in appendixFiles)
                                     {
                                         var filename = Path.GetFileNameWithoutExtension(sourceFile);
                                         if (appendixFilenames.ContainsKey(sourceFile.Path) && !string.IsNullOrWhiteSpace(appendixFilenames[sourceFile.Path]))
@@ -426,14 +426,14 @@ namespace Telmevio.DocuRouter.Common
 
                                         File.Copy(sourceFile.Path, destinationFile, true);
 
-                                        finalDocumentPath.Add(new TelmevioFile
+                                        finalAppendixFiles.Add(new TelmevioFile
                                         {
                                             Convertible = sourceFile.Convertible,
                                             Path = destinationFile
                                         });
                                     }
 
-                                    documentPath = new List<TelmevioFile>(finalDocumentPath);
+                                    appendixFiles = new List<TelmevioFile>(finalAppendixFiles);
                                 }
                             }
                         }
@@ -452,7 +452,7 @@ namespace Telmevio.DocuRouter.Common
                                     continue;
                                 }
 
-                                documentPath.Add(new TelmevioFile
+                                appendixFiles.Add(new TelmevioFile
                                                      {
                                                          Path = filename.Trim(),
                                                          Convertible = true
@@ -497,10 +497,10 @@ namespace Telmevio.DocuRouter.Common
 
                         _Log.InfoFormat(
                             string.Format("Document with {0} appendix documents will be sent.",
-                                          documentPath.Count),
+                                          appendixFiles.Count),
                             new object[] { });
 
-                        documentsToSend.AddRange(documentPath);
+                        documentsToSend.AddRange(appendixFiles);
 
                         if (configuration.MergeAttachments && !configuration.SendAsOriginal && !configuration.SendAttachmentAsOriginal)
                         {
