@@ -475,15 +475,15 @@ namespace Telmevio.DocuRouter.Common
                         }
                         else
                         {
-                            var originalFilePath = _dms.ExportDocumentWithAnnotations(configuration.DocuwareFileCabinet,
-                                                                                      document.DocumentId,
-                                                                                      configuration.AddAnnotations);
+                            var annotatedFilePath = _dms.ExportDocumentWithAnnotations(configuration.DocuwareFileCabinet,
+                                                                                       document.DocumentId,
+                                                                                       configuration.AddAnnotations);
                             if (configuration.ProtectPdfFiles && !configuration.MergeAttachments)
                             {
-                                Imaging.Converter.ProtectPdfFile(originalFilePath, ReplacePlaceholders(configuration.PasswordForPdfFiles, this._variables, false));
+                                Imaging.Converter.ProtectPdfFile(annotatedFilePath, ReplacePlaceholders(configuration.PasswordForPdfFiles, this._variables, false));
                             }
 
-                            documentsToSend.Add(originalFilePath);
+                            documentsToSend.Add(annotatedFilePath);
                         }
 
                         FileSystem.NormalizeFiles(ref documentsToSend,
