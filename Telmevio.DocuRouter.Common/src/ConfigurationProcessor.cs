@@ -360,7 +360,7 @@ namespace Telmevio.DocuRouter.Common
                                         appendixFiles.AddRange(originalAttachmentDocuments);
 
                                         foreach (var attachmentPath in originalAttachmentDocuments)
-                                            appendixFilenames.Add((string)attachmentPath,
+                                            appendixFilenames.Add(attachmentPath,
                                                 FileSystem.RemoveInvalidChars(GetVariableValue("AppendixFilename") ?? string.Empty));
                                     }
                                     else
@@ -495,10 +495,7 @@ namespace Telmevio.DocuRouter.Common
 
                         #region Sending mail
 
-                        _Log.InfoFormat(
-                            string.Format("Document with {0} appendix documents will be sent.",
-                                          appendixFiles.Count),
-                            new object[] { });
+                        _Log.InfoFormat("Document with {0} appendix documents will be sent.", appendixFiles.Count);
 
                         documentsToSend.AddRange(appendixFiles);
 
