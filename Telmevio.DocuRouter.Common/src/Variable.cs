@@ -55,8 +55,8 @@ namespace Telmevio.DocuRouter.Common
         public object Value { get { return _value; } set { _value = value; } }
 
         /// <summary>
-        /// Returns every distinct placeholder in the value, keyed as above, each mapped to null so
-        /// it can be filled in later.
+        /// Returns every distinct placeholder in the value, keyed "DW:Name", "DWA:Name" or Name, each
+        /// mapped to null so it can be filled in later.
         /// </summary>
         public Dictionary<string, string> GetPlaceholdersWithValues()
         {
@@ -114,7 +114,7 @@ namespace Telmevio.DocuRouter.Common
                 case SettingsType.Udf:
                     break;
                 case SettingsType.Sql:
-                    foreach (Match match in Regex.Matches(Convert.ToString(((SqlType)_value).Query), regex))
+                    foreach (Match match in Regex.Matches(((SqlType)_value).Query, regex))
                     {
                         string typ = string.Empty;
                         if (match.Groups["VarType"].Value == "DW") typ = "DW:";
