@@ -78,8 +78,6 @@ namespace Telmevio.DocuRouter.Common
 
         private string GetVariableValue(string name)
         {
-            string value = string.Empty;
-
             if (_variables.ContainsKey(name))
                 return _variables[name];
             else
@@ -95,13 +93,9 @@ namespace Telmevio.DocuRouter.Common
 
         private void ReplaceMetadataCollectionPlaceholders(ref MetadataCollection metadataCollection)
         {
-            foreach (Metadata keyValue in metadataCollection)
+            foreach (Metadata field in metadataCollection)
             {
-                var fieldValue = keyValue.FieldValue;
-
-                fieldValue = ReplacePlaceholders(fieldValue, _variables);
-
-                keyValue.FieldValue = fieldValue;
+                field.FieldValue = ReplacePlaceholders(field.FieldValue, _variables);
             }
         }
 
@@ -215,7 +209,7 @@ namespace Telmevio.DocuRouter.Common
                             {
                                 switch (variable.VariableType)
                                 {
-                                    case SettingsType.@Sql:
+                                    case SettingsType.Sql:
                                         {
                                             _Log.DebugFormat("Set placeholders in Sql Variable: \"{0}\" Value: \"{1}\"",
                                                              variable.Name,
@@ -296,7 +290,7 @@ namespace Telmevio.DocuRouter.Common
 
                         var shouldSendMail = !string.IsNullOrWhiteSpace(GetVariableValue("SendByEmailAllowed"));
 
-                        var documentPath = new List<TelmevioFile>();
+                        var appendixFiles = new List<TelmevioFile>();
 
                         #region Process Appendix
 
@@ -306,8 +300,8 @@ namespace Telmevio.DocuRouter.Common
 
                             // Prepare appendix search
                             Guid fileCabinet;
-                            SearchMode mode2;
-                            var appendixSearchCriteria = configuration.GetAppendixSearchCriteria(out fileCabinet, out mode2);
+                            SearchMode appendixSearchMode;
+                            var appendixSearchCriteria = configuration.GetAppendixSearchCriteria(out fileCabinet, out appendixSearchMode);
 
                             if (appendixSearchCriteria != null)
                             {
@@ -320,7 +314,7 @@ namespace Telmevio.DocuRouter.Common
                                 ReplaceMetadataCollectionPlaceholders(ref appendixSearchCriteria);
 
                                 // Execute search
-                                var attachmentDocuments = _dms.SearchFileCabinet(fileCabinet, appendixSearchCriteria, mode2);
+                                var attachmentDocuments = _dms.SearchFileCabinet(fileCabinet, appendixSearchCriteria, appendixSearchMode);
 
                                 var attachmentResultPath = FileSystem.GetUniqueTemporaryDirectory(true);
 
@@ -363,10 +357,10 @@ namespace Telmevio.DocuRouter.Common
                                     if (configuration.SendAttachmentAsOriginal)
                                     {
                                         var originalAttachmentDocuments = _dms.ExportDocument(fileCabinet, attachmentDocument.DocumentId, null);
-                                        documentPath.AddRange(originalAttachmentDocuments);
+                                        appendixFiles.AddRange(originalAttachmentDocuments);
 
                                         foreach (var attachmentPath in originalAttachmentDocuments)
-                                            appendixFilenames.Add((string)attachmentPath,
+                                            appendixFilenames.Add(attachmentPath,
                                                 FileSystem.RemoveInvalidChars(GetVariableValue("AppendixFilename") ?? string.Empty));
                                     }
                                     else
@@ -374,7 +368,7 @@ namespace Telmevio.DocuRouter.Common
                                         appendixFilenames.Add(resultDocument,
                                             FileSystem.RemoveInvalidChars(GetVariableValue("AppendixFilename") ?? string.Empty));
 
-                                        documentPath.Add(resultDocument);
+                                        appendixFiles.Add(resultDocument);
                                     }
 
                                     // Restore variables
@@ -385,7 +379,7 @@ namespace Telmevio.DocuRouter.Common
                                 if (!GetVariableValue("AppendixFilename").Contains("DWA:"))
                                 {
                                     _Log.Info("Processing attachments with static name");
-                                    FileSystem.NormalizeFiles(ref documentPath,
+                                    FileSystem.NormalizeFiles(ref appendixFiles,
                                                           FileSystem.RemoveInvalidChars(GetVariableValue("AppendixFilename") ?? string.Empty),
                                                           RenameOption.Increment);
                                 }
@@ -416,8 +410,8 @@ namespace Telmevio.DocuRouter.Common
                                             File.Delete(file);
                                     }
 
-                                    var finalDocumentPath = new List<TelmevioFile>(documentPath.Count);
-                                    foreach (TelmevioFile sourceFile in documentPath)
+                                    var finalAppendixFiles = new List<TelmevioFile>(appendixFiles.Count);
+                                    foreach (TelmevioFile sourceFile in appendixFiles)
                                     {
                                         var filename = Path.GetFileNameWithoutExtension(sourceFile);
                                         if (appendixFilenames.ContainsKey(sourceFile.Path) && !string.IsNullOrWhiteSpace(appendixFilenames[sourceFile.Path]))
@@ -432,14 +426,14 @@ namespace Telmevio.DocuRouter.Common
 
                                         File.Copy(sourceFile.Path, destinationFile, true);
 
-                                        finalDocumentPath.Add(new TelmevioFile
+                                        finalAppendixFiles.Add(new TelmevioFile
                                         {
                                             Convertible = sourceFile.Convertible,
                                             Path = destinationFile
                                         });
                                     }
 
-                                    documentPath = new List<TelmevioFile>(finalDocumentPath);
+                                    appendixFiles = new List<TelmevioFile>(finalAppendixFiles);
                                 }
                             }
                         }
@@ -458,7 +452,7 @@ namespace Telmevio.DocuRouter.Common
                                     continue;
                                 }
 
-                                documentPath.Add(new TelmevioFile
+                                appendixFiles.Add(new TelmevioFile
                                                      {
                                                          Path = filename.Trim(),
                                                          Convertible = true
@@ -481,15 +475,15 @@ namespace Telmevio.DocuRouter.Common
                         }
                         else
                         {
-                            var originalFilePath = _dms.ExportDocumentWithAnnotations(configuration.DocuwareFileCabinet,
-                                                                                      document.DocumentId,
-                                                                                      configuration.AddAnnotations);
+                            var annotatedFilePath = _dms.ExportDocumentWithAnnotations(configuration.DocuwareFileCabinet,
+                                                                                       document.DocumentId,
+                                                                                       configuration.AddAnnotations);
                             if (configuration.ProtectPdfFiles && !configuration.MergeAttachments)
                             {
-                                Imaging.Converter.ProtectPdfFile(originalFilePath, ReplacePlaceholders(configuration.PasswordForPdfFiles, this._variables, false));
+                                Imaging.Converter.ProtectPdfFile(annotatedFilePath, ReplacePlaceholders(configuration.PasswordForPdfFiles, this._variables, false));
                             }
 
-                            documentsToSend.Add(originalFilePath);
+                            documentsToSend.Add(annotatedFilePath);
                         }
 
                         FileSystem.NormalizeFiles(ref documentsToSend,
@@ -501,12 +495,9 @@ namespace Telmevio.DocuRouter.Common
 
                         #region Sending mail
 
-                        _Log.InfoFormat(
-                            string.Format("Document with {0} appendix documents will be sent.",
-                                          documentPath.Count),
-                            new object[] { });
+                        _Log.InfoFormat("Document with {0} appendix documents will be sent.", appendixFiles.Count);
 
-                        documentsToSend.AddRange(documentPath);
+                        documentsToSend.AddRange(appendixFiles);
 
                         if (configuration.MergeAttachments && !configuration.SendAsOriginal && !configuration.SendAttachmentAsOriginal)
                         {
