@@ -416,9 +416,7 @@ namespace DocuRouter.Administration.SettingsControls
 
         private bool ValidateInput()
         {
-            bool result = true;
-
-            result = CheckInvalidVariableUsage();
+            bool result = CheckInvalidVariableUsage();
 
             if (! result)
                 OnLockOnError(! result);
@@ -468,8 +466,7 @@ namespace DocuRouter.Administration.SettingsControls
             if (messages.Count > 0)
                 MessageBox.Show("Please check your variable configuration.\n\n" + messages.Aggregate((list, single) => list + single), DisplayName, MessageBoxButtons.OK, MessageBoxIcon.Warning);
 
-            bool rsult = messages.Count == 0;
-            return rsult;
+            return messages.Count == 0;
         }
 
         private void btnAddNewVariable_Click(object sender, EventArgs e)
