@@ -228,7 +228,7 @@ namespace DocuRouter.Administration.SettingsControls
                 }
 
                 // Finds the "Datasource" row in the same category as the edited "Type" row.
-                int parentIndex = gridVariables.Item.IndexOf(args.ChangedItem.Parent.Label, "Datasource");
+                int datasourceIndex = gridVariables.Item.IndexOf(args.ChangedItem.Parent.Label, "Datasource");
                 SettingsType type = (SettingsType)args.ChangedItem.Value;
                 Variable variable = CurrentConfiguration.GetVariable(args.ChangedItem.Parent.Label);
 
@@ -238,11 +238,11 @@ namespace DocuRouter.Administration.SettingsControls
                         // The type is stored before the attribute is built, because
                         // GetExtendedTagAttribute picks editor settings by type.
                         variable.VariableType = type;
-                        gridVariables.Item[parentIndex].Value = string.Empty;
+                        gridVariables.Item[datasourceIndex].Value = string.Empty;
                         // The attribute is attached after the value is replaced, because it
                         // belongs to the new object.
-                        TypeDescriptor.AddAttributes(gridVariables.Item[parentIndex].Value, new Attribute[] { GetExtendedTagAttribute(variable) });
-                        gridVariables.Item[parentIndex].CustomEditor = new UISimpleTypeEditor();
+                        TypeDescriptor.AddAttributes(gridVariables.Item[datasourceIndex].Value, new Attribute[] { GetExtendedTagAttribute(variable) });
+                        gridVariables.Item[datasourceIndex].CustomEditor = new UISimpleTypeEditor();
                         break;
 
                     // Leaves the variable's type and datasource unchanged.
@@ -256,14 +256,14 @@ namespace DocuRouter.Administration.SettingsControls
                         variable.VariableType = type;
                         // A new SQL datasource starts with an empty connection string and query,
                         // on SqlServer.
-                        gridVariables.Item[parentIndex].Value = new SqlType
+                        gridVariables.Item[datasourceIndex].Value = new SqlType
                                                                 {
                                                                     ConnectionString = string.Empty,
                                                                     DatabaseType = "SqlServer",
                                                                     Query = string.Empty
                                                                 };
-                        TypeDescriptor.AddAttributes(gridVariables.Item[parentIndex].Value, new Attribute[] { GetExtendedTagAttribute(variable) });
-                        gridVariables.Item[parentIndex].CustomEditor = new UISqlQueryEditor();
+                        TypeDescriptor.AddAttributes(gridVariables.Item[datasourceIndex].Value, new Attribute[] { GetExtendedTagAttribute(variable) });
+                        gridVariables.Item[datasourceIndex].CustomEditor = new UISqlQueryEditor();
                         break;
 
                     case SettingsType.Documentation:
@@ -297,11 +297,11 @@ namespace DocuRouter.Administration.SettingsControls
                 }
 
                 if (_docuwareFields != null)
-                    foreach (DocuwareField variable in _docuwareFields)
+                    foreach (DocuwareField field in _docuwareFields)
                         placeholders.Add(new Placeholder
                                          {
                                              Category = "File Cabinet Field",
-                                             Name = "DW:" + variable.DatabaseName,
+                                             Name = "DW:" + field.DatabaseName,
                                              Value = ""
                                          });
             }
@@ -321,11 +321,11 @@ namespace DocuRouter.Administration.SettingsControls
                     List<DocuwareField> fields = DocuwareProxy.GetDialogFields(fileCabinetId, CurrentConfiguration.AppendixSearchDialog);
                     fields.Sort();
 
-                    foreach (DocuwareField variable in fields)
+                    foreach (DocuwareField field in fields)
                         placeholders.Add(new Placeholder
                                          {
                                              Category = "Appendix File Cabinet Field",
-                                             Name = "DWA:" + variable.DatabaseName,
+                                             Name = "DWA:" + field.DatabaseName,
                                              Value = ""
                                          });
                 }
@@ -431,7 +431,7 @@ namespace DocuRouter.Administration.SettingsControls
         private bool CheckInvalidVariableUsage()
         {
             string invalidVariable = "Variable {0} is not defined. Please check configuration of variable: {1}\n";
-            string reflection = "Circular reference in configuration of {0}.";
+            string circularReference = "Circular reference in configuration of {0}.";
             List<string> messages = new List<string>();
 
             List<string> variableNames = gridVariables.Item.GetCategories();
@@ -458,7 +458,7 @@ namespace DocuRouter.Administration.SettingsControls
 
                     // This is reported only when a datasource names its own variable.
                     if (match.Value.Trim(new[] { '{', '}' }) == variableName)
-                        messages.Add(string.Format(reflection, variableName));
+                        messages.Add(string.Format(circularReference, variableName));
                 }
             }
 
@@ -520,15 +520,15 @@ namespace DocuRouter.Administration.SettingsControls
             if (e.Button != MouseButtons.Right)
                 return;
 
-            GridItem result = gridVariables.SelectedGridItem;
+            GridItem selectedItem = gridVariables.SelectedGridItem;
             string categoryName = "";
 
             // Both a property row and a category row lead to their variable; any other selection
             // shows no menu.
-            if (result?.GridItemType == GridItemType.Property)
-                categoryName = result.Parent.Label;
-            else if (result?.GridItemType == GridItemType.Category)
-                categoryName = result.Label;
+            if (selectedItem?.GridItemType == GridItemType.Property)
+                categoryName = selectedItem.Parent.Label;
+            else if (selectedItem?.GridItemType == GridItemType.Category)
+                categoryName = selectedItem.Label;
 
             if (string.IsNullOrEmpty(categoryName))
                 return;
