@@ -107,20 +107,20 @@ namespace DocuRouter.Administration.UserControls
                     { {"HtmlEnabled", false } }
                 } });
 
-                var customItem3 = new CustomProperty();
+                var customProperty = new CustomProperty();
                 // OnPropertyValueChanged compares the row label with _valueDescriptionString, so
                 // changing ValueDescriptionString after the grid is built makes that check miss
                 // these rows.
-                customItem3.Name = _valueDescriptionString;
-                customItem3.Value = value;
-                customItem3.IsReadOnly = false;
-                customItem3.Visible = true;
-                customItem3.Description = "Please enter a Docuware like search string";
-                customItem3.Category = "Field: " + field.DisplayName;
-                customItem3.CustomEditor = new UISimpleTypeEditor();
+                customProperty.Name = _valueDescriptionString;
+                customProperty.Value = value;
+                customProperty.IsReadOnly = false;
+                customProperty.Visible = true;
+                customProperty.Description = "Please enter a Docuware like search string";
+                customProperty.Category = "Field: " + field.DisplayName;
+                customProperty.CustomEditor = new UISimpleTypeEditor();
                 // GetSearchCriteria reads only rows whose Tag is a DocuwareField.
-                customItem3.Tag = field;
-                gridFields.Item.Add(customItem3);
+                customProperty.Tag = field;
+                gridFields.Item.Add(customProperty);
             }
 
             gridFields.Refresh();
@@ -301,8 +301,7 @@ namespace DocuRouter.Administration.UserControls
             else
                 metaCollection.FileCabinetGuid = _metadataCollection.FileCabinetGuid;
 
-            PropertyGridEx prop = gridFields;
-            foreach (CustomProperty item in prop.Item)
+            foreach (CustomProperty item in gridFields.Item)
             {
                 DocuwareField field = item.Tag as DocuwareField;
                 // Blank or whitespace-only values are left out of the result.
