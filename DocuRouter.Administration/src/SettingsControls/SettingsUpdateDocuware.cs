@@ -63,8 +63,7 @@ namespace DocuRouter.Administration.SettingsControls
             // Runs on the control's Load event. DocuwareProxy and CurrentConfiguration must
             // already be set by then.
             dws.DocuwareProxy = this.DocuwareProxy;
-            var defs = CurrentConfiguration.GetMetadataUpdateData();
-            dws.MetadataCollection = defs;
+            dws.MetadataCollection = CurrentConfiguration.GetMetadataUpdateData();
             dws.IsSearchMode = false;
             // Any edit in the embedded editor marks the page as dirty.
             dws.ValueChanged += (object o, System.EventArgs args) => this.IsDirty = true;
