@@ -935,7 +935,7 @@ namespace Telmevio.Imaging
                     var page = pdfDoc.Pages[0];
                     // The region is given at 300 dpi and is converted to the page's default
                     // resolution, e.g. x 600 at 300 dpi becomes 144 at 72 dpi.
-                    var region2 = ResizeRect(
+                    var resizedRegion = ResizeRect(
                         new RectangleF { Location = region.Location, Size = region.Size },
                         300,
                         (int)page.DefaultResolution.Horizontal);
@@ -943,10 +943,10 @@ namespace Telmevio.Imaging
                     // (origin bottom left), where the text region is addressed.
                     var transform = page.GetTrasformFromPageSpaceToImageSpace(page.DefaultResolution);
                     transform.Invert();
-                    var region3 = GraphicsUtils.TransformRect(region2, PointFAffineTransform.FromMatrix(transform));
+                    var pageRegion = GraphicsUtils.TransformRect(resizedRegion, PointFAffineTransform.FromMatrix(transform));
 
                     // Missing text regions yield an empty string and do not throw.
-                    var text = page.TextRegion?.GetSubregion(region3, PdfTextSelectionMode.Glyph)?.TextContent ?? string.Empty;
+                    var text = page.TextRegion?.GetSubregion(pageRegion, PdfTextSelectionMode.Glyph)?.TextContent ?? string.Empty;
 
                     return text;
                 }
