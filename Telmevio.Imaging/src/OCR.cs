@@ -973,10 +973,10 @@ namespace Telmevio.Imaging
             float yRes = image.Resolution.Vertical;
 
             // Store origin of ocr.
-            int x = Convert.ToInt32(((region.Region.X / (double)300) * xRes));
-            int y = Convert.ToInt32(((region.Region.Y / (double)300) * yRes));
-            int width = Convert.ToInt32(((region.Region.Width / (double)300) * xRes));
-            int height = Convert.ToInt32(((region.Region.Height / (double)300) * yRes));
+            int x = Convert.ToInt32(((region.Region.X / 300.0) * xRes));
+            int y = Convert.ToInt32(((region.Region.Y / 300.0) * yRes));
+            int width = Convert.ToInt32(((region.Region.Width / 300.0) * xRes));
+            int height = Convert.ToInt32(((region.Region.Height / 300.0) * yRes));
 
             return new RecognitionRegion(new RegionOfInterest(x, y, width, height), region.Language);
         }
