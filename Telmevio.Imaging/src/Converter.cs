@@ -1032,13 +1032,13 @@ namespace Telmevio.Imaging
                 // Set render settings.
                 SetRenderingSettings(ref pages);
 
-                VintasoftImage image1 = pages[0];
+                VintasoftImage firstPage = pages[0];
 
                 // check if there was an error during loading
                 if (pages[0].LoadingError)
                     throw new Exception("Unable to load the image: " + pages[0].LoadingErrorString);
 
-                using (VintasoftImage thumbnail = image1.GetThumbnail(size))
+                using (VintasoftImage thumbnail = firstPage.GetThumbnail(size))
                 {
                     Image bitmap = thumbnail.GetAsBitmap();
 
