@@ -878,7 +878,7 @@ namespace Telmevio.Imaging
 
                 // Pages collect in pagesTmp until a split point or the last page, then pagesTmp is
                 // written out and emptied. For 6 pages, split-before with pagesToSplit {0, 3},
-                // SplitDocument fires at i = 2 and i = 5, which gives pages 0-2 and 3-5.
+                // IsSplitPage is true at i = 2 and i = 5, which gives pages 0-2 and 3-5.
                 for (var i = 0; i < pages.Count; i++)
                 {
                     // An invalid page is left out, but the split check below still runs for it.
@@ -886,7 +886,7 @@ namespace Telmevio.Imaging
                         pagesTmp.Add(pages[i]);
 
                     // Check if the current page is a pageToSplit.
-                    if (SplitDocument(splitAfterPage, i, pagesToSplit) || i == pages.Count - 1)
+                    if (IsSplitPage(splitAfterPage, i, pagesToSplit) || i == pages.Count - 1)
                     {
                         if (removeSplitPage && pagesTmp.Count > 0)
                         {
@@ -988,7 +988,7 @@ namespace Telmevio.Imaging
         /// <param name="currentPage"></param>
         /// <param name="pagesToSplit"></param>
         /// <returns></returns>
-        private static bool SplitDocument(bool splitAfterPage, int currentPage, List<int> pagesToSplit)
+        private static bool IsSplitPage(bool splitAfterPage, int currentPage, List<int> pagesToSplit)
         {
             if (splitAfterPage)
             {
