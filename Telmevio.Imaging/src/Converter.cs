@@ -1420,12 +1420,9 @@ namespace Telmevio.Imaging
 
         public static string MergePdfFiles(List<TelmevioFile> sourceFiles)
         {
-            const string timeFormat = "f";
-
             string targetFile = FileSystem.GetTemporaryFile("pdf");
             using (var pdfDocument = new PdfDocument(targetFile, PdfFormat.Pdf_17))
             {
-                string timeStamp = DateTime.Now.ToString(timeFormat);
                 foreach (TelmevioFile sourceFile in sourceFiles)
                 {
                     int c = 0;
