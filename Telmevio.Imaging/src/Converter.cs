@@ -1425,18 +1425,18 @@ namespace Telmevio.Imaging
             {
                 foreach (TelmevioFile sourceFile in sourceFiles)
                 {
-                    int c = 0;
+                    int pageCount = 0;
                     using (var currentFile = new PdfDocument((string)sourceFile))
                     {
                         foreach (PdfPage pdfPage in currentFile.Pages)
                         {
-                            c++;
+                            pageCount++;
 
                             pdfDocument.Pages.Add(pdfPage);
 
                             // Changes are saved every 10 pages and again at the end of each source
                             // file.
-                            if (c % 10 == 0)
+                            if (pageCount % 10 == 0)
                                 pdfDocument.SaveChanges();
                         }
 
