@@ -684,7 +684,6 @@ namespace Telmevio.Imaging
                     encoder.Settings.Compression = InternalImageCompression;
                     encoder.Settings.UseStrips = false;
                     encoder.Settings.SaveJpegAsGrayscale = true;
-                    encoder.Settings.UseStrips = false;
 
                     pages.SaveSync(imageStream, encoder);
                 }
