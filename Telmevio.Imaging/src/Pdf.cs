@@ -273,9 +273,9 @@ namespace Telmevio.Imaging
           {
             // Messages that are neither warnings nor errors are ignored.
             if (message is PdfRuntimeWarning)
-              warnings.Add(((Exception)message).Message);
+              warnings.Add(message.Message);
             else if (message is PdfRuntimeError)
-              errors.Add(((Exception)message).Message);
+              errors.Add(message.Message);
           }
         }
       }
