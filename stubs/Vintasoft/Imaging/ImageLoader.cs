@@ -103,12 +103,12 @@ namespace Vintasoft.Imaging
                     for (var y = 0; y < height; y++)
                         Marshal.Copy(raster, y * width, locked.Scan0 + y * locked.Stride, width);
                     bitmap.UnlockBits(locked);
-                    var x = tiff.GetField(TiffTag.XRESOLUTION);
+                    var xRes = tiff.GetField(TiffTag.XRESOLUTION);
                     var yRes = tiff.GetField(TiffTag.YRESOLUTION);
                     var unit = tiff.GetFieldDefaulted(TiffTag.RESOLUTIONUNIT)[0].ToInt();
                     var factor = unit == (int)ResUnit.CENTIMETER ? 2.54f : 1f;
-                    var resolution = x == null || yRes == null ? new Resolution(96, 96)
-                        : new Resolution(x[0].ToFloat() * factor, yRes[0].ToFloat() * factor);
+                    var resolution = xRes == null || yRes == null ? new Resolution(96, 96)
+                        : new Resolution(xRes[0].ToFloat() * factor, yRes[0].ToFloat() * factor);
                     pages.Add(new VintasoftImage(bitmap, bits * samples, resolution, "Tiff"));
                 }
                 while (tiff.ReadDirectory());
