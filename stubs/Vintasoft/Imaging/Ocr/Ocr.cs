@@ -198,8 +198,8 @@ namespace Vintasoft.Imaging.Ocr.Tesseract
         public OcrPage Recognize(VintasoftImage image)
         {
             var area = RecognitionRegion?.Rectangle ?? new Rectangle(0, 0, image.Width, image.Height);
-            var text = RecognizeArea(image, area, _language);
-            return new OcrPage(text == null ? new List<OcrObject>() : new List<OcrObject> { text });
+            var textObject = RecognizeArea(image, area, _language);
+            return new OcrPage(textObject == null ? new List<OcrObject>() : new List<OcrObject> { textObject });
         }
 
         /// <summary>Ends the session.</summary>
