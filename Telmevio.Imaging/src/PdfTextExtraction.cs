@@ -71,17 +71,17 @@ namespace Telmevio.Imaging
                 // to both axes even when the vertical resolution differs.
                 var resizedRect = ResizeRect(new RectangleF(rect.Location, rect.Size), 300, (int)pageHorizontalResolution);
 
-                var transformInToOrient = page.GetTrasformFromPageSpaceToImageSpace(new Vintasoft.Imaging.Resolution(pageHorizontalResolution, pageVerticalResolution));
+                var transform = page.GetTrasformFromPageSpaceToImageSpace(new Vintasoft.Imaging.Resolution(pageHorizontalResolution, pageVerticalResolution));
                 // The transform maps page space to image space; inverting it carries the
                 // image-space rectangle back into page coordinates, where the text region is
                 // addressed.
-                transformInToOrient.Invert();
+                transform.Invert();
 
-                var orientRegion = GraphicsUtils.TransformRect(resizedRect, PointFAffineTransform.FromMatrix(transformInToOrient));
+                var pageRegion = GraphicsUtils.TransformRect(resizedRect, PointFAffineTransform.FromMatrix(transform));
 
                 // A page with no text layer has a null TextRegion, so the result is an empty
                 // string rather than an exception.
-                var text = page.TextRegion?.GetSubregion(orientRegion, Vintasoft.Imaging.Pdf.Content.TextExtraction.PdfTextSelectionMode.Region)?.TextContent;
+                var text = page.TextRegion?.GetSubregion(pageRegion, Vintasoft.Imaging.Pdf.Content.TextExtraction.PdfTextSelectionMode.Region)?.TextContent;
                 return text ?? string.Empty;
 
             }
