@@ -684,7 +684,6 @@ namespace Telmevio.Imaging
                     encoder.Settings.Compression = InternalImageCompression;
                     encoder.Settings.UseStrips = false;
                     encoder.Settings.SaveJpegAsGrayscale = true;
-                    encoder.Settings.UseStrips = false;
 
                     pages.SaveSync(imageStream, encoder);
                 }
@@ -878,7 +877,7 @@ namespace Telmevio.Imaging
 
                 // Pages collect in pagesTmp until a split point or the last page, then pagesTmp is
                 // written out and emptied. For 6 pages, split-before with pagesToSplit {0, 3},
-                // SplitDocument fires at i = 2 and i = 5, which gives pages 0-2 and 3-5.
+                // IsSplitPage is true at i = 2 and i = 5, which gives pages 0-2 and 3-5.
                 for (var i = 0; i < pages.Count; i++)
                 {
                     // An invalid page is left out, but the split check below still runs for it.
@@ -886,7 +885,7 @@ namespace Telmevio.Imaging
                         pagesTmp.Add(pages[i]);
 
                     // Check if the current page is a pageToSplit.
-                    if (SplitDocument(splitAfterPage, i, pagesToSplit) || i == pages.Count - 1)
+                    if (IsSplitPage(splitAfterPage, i, pagesToSplit) || i == pages.Count - 1)
                     {
                         if (removeSplitPage && pagesTmp.Count > 0)
                         {
@@ -988,7 +987,7 @@ namespace Telmevio.Imaging
         /// <param name="currentPage"></param>
         /// <param name="pagesToSplit"></param>
         /// <returns></returns>
-        private static bool SplitDocument(bool splitAfterPage, int currentPage, List<int> pagesToSplit)
+        private static bool IsSplitPage(bool splitAfterPage, int currentPage, List<int> pagesToSplit)
         {
             if (splitAfterPage)
             {
@@ -1032,13 +1031,13 @@ namespace Telmevio.Imaging
                 // Set render settings.
                 SetRenderingSettings(ref pages);
 
-                VintasoftImage image1 = pages[0];
+                VintasoftImage firstPage = pages[0];
 
                 // check if there was an error during loading
                 if (pages[0].LoadingError)
                     throw new Exception("Unable to load the image: " + pages[0].LoadingErrorString);
 
-                using (VintasoftImage thumbnail = image1.GetThumbnail(size))
+                using (VintasoftImage thumbnail = firstPage.GetThumbnail(size))
                 {
                     Image bitmap = thumbnail.GetAsBitmap();
 
@@ -1420,26 +1419,23 @@ namespace Telmevio.Imaging
 
         public static string MergePdfFiles(List<TelmevioFile> sourceFiles)
         {
-            const string timeFormat = "f";
-
             string targetFile = FileSystem.GetTemporaryFile("pdf");
             using (var pdfDocument = new PdfDocument(targetFile, PdfFormat.Pdf_17))
             {
-                string timeStamp = DateTime.Now.ToString(timeFormat);
                 foreach (TelmevioFile sourceFile in sourceFiles)
                 {
-                    int c = 0;
+                    int pageCount = 0;
                     using (var currentFile = new PdfDocument((string)sourceFile))
                     {
                         foreach (PdfPage pdfPage in currentFile.Pages)
                         {
-                            c++;
+                            pageCount++;
 
                             pdfDocument.Pages.Add(pdfPage);
 
                             // Changes are saved every 10 pages and again at the end of each source
                             // file.
-                            if (c % 10 == 0)
+                            if (pageCount % 10 == 0)
                                 pdfDocument.SaveChanges();
                         }
 

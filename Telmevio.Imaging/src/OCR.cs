@@ -935,7 +935,7 @@ namespace Telmevio.Imaging
                     var page = pdfDoc.Pages[0];
                     // The region is given at 300 dpi and is converted to the page's default
                     // resolution, e.g. x 600 at 300 dpi becomes 144 at 72 dpi.
-                    var region2 = ResizeRect(
+                    var resizedRegion = ResizeRect(
                         new RectangleF { Location = region.Location, Size = region.Size },
                         300,
                         (int)page.DefaultResolution.Horizontal);
@@ -943,10 +943,10 @@ namespace Telmevio.Imaging
                     // (origin bottom left), where the text region is addressed.
                     var transform = page.GetTrasformFromPageSpaceToImageSpace(page.DefaultResolution);
                     transform.Invert();
-                    var region3 = GraphicsUtils.TransformRect(region2, PointFAffineTransform.FromMatrix(transform));
+                    var pageRegion = GraphicsUtils.TransformRect(resizedRegion, PointFAffineTransform.FromMatrix(transform));
 
                     // Missing text regions yield an empty string and do not throw.
-                    var text = page.TextRegion?.GetSubregion(region3, PdfTextSelectionMode.Glyph)?.TextContent ?? string.Empty;
+                    var text = page.TextRegion?.GetSubregion(pageRegion, PdfTextSelectionMode.Glyph)?.TextContent ?? string.Empty;
 
                     return text;
                 }
@@ -973,10 +973,10 @@ namespace Telmevio.Imaging
             float yRes = image.Resolution.Vertical;
 
             // Store origin of ocr.
-            int x = Convert.ToInt32(((region.Region.X / (double)300) * xRes));
-            int y = Convert.ToInt32(((region.Region.Y / (double)300) * yRes));
-            int width = Convert.ToInt32(((region.Region.Width / (double)300) * xRes));
-            int height = Convert.ToInt32(((region.Region.Height / (double)300) * yRes));
+            int x = Convert.ToInt32(((region.Region.X / 300.0) * xRes));
+            int y = Convert.ToInt32(((region.Region.Y / 300.0) * yRes));
+            int width = Convert.ToInt32(((region.Region.Width / 300.0) * xRes));
+            int height = Convert.ToInt32(((region.Region.Height / 300.0) * yRes));
 
             return new RecognitionRegion(new RegionOfInterest(x, y, width, height), region.Language);
         }
