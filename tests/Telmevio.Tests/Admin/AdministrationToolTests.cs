@@ -183,7 +183,7 @@ namespace Telmevio.Tests.Admin
         #endregion
 
         [Fact]
-        public void A2_ConfigurationsAreAddedRenamedDeletedAndActivated()
+        public void ConfigurationsAreAddedRenamedDeletedAndActivated()
         {
             var page = Page<SettingsConfigurations>();
             var list = Find<ListView>(page, "listConfigurations");
@@ -215,7 +215,7 @@ namespace Telmevio.Tests.Admin
         }
 
         [Fact]
-        public void A3_DocuwareAccessIsSavedAndABlankServerTakesTheDefaults()
+        public void DocuwareAccessIsSavedAndABlankServerTakesTheDefaults()
         {
             Choose("Invoices");
             var page = Page<SettingsDocuware>();
@@ -237,7 +237,7 @@ namespace Telmevio.Tests.Admin
         }
 
         [Fact]
-        public void A4_SearchCriteriaAndOperatorAreSaved()
+        public void SearchCriteriaAndOperatorAreSaved()
         {
             Choose("Invoices");
             var page = Page<SettingsFileCabinetSearch>();
@@ -254,7 +254,7 @@ namespace Telmevio.Tests.Admin
         }
 
         [Fact]
-        public void A5_ValuesToWriteBackAreSaved()
+        public void ValuesToWriteBackAreSaved()
         {
             Choose("Invoices");
             var page = Page<SettingsUpdateDocuware>();
@@ -267,7 +267,7 @@ namespace Telmevio.Tests.Admin
         }
 
         [Fact]
-        public void A6_AppendixFromFilesAndFromAFileCabinetSearchIsSaved()
+        public void AppendixFromFilesAndFromAFileCabinetSearchIsSaved()
         {
             Choose("Invoices");
             var page = Page<SettingsAppendix>();
@@ -306,7 +306,7 @@ namespace Telmevio.Tests.Admin
         }
 
         [Fact]
-        public void A7_MergingExcludesOriginalsAndTheIncrementationReachesTheConsoleSetting()
+        public void MergingExcludesOriginalsAndTheIncrementationReachesTheConsoleSetting()
         {
             Choose("Invoices");
             var page = Page<SettingsPdfConversion>();
@@ -323,7 +323,7 @@ namespace Telmevio.Tests.Admin
         }
 
         [Fact]
-        public void A8_SimulationModeIsSavedAndTheRecipientChecked()
+        public void SimulationModeIsSavedAndTheRecipientChecked()
         {
             Choose("Invoices");
             var page = Page<SettingsSimulationMode>();
@@ -351,7 +351,7 @@ namespace Telmevio.Tests.Admin
         }
 
         [Fact]
-        public void A9_AVariableIsAddedRetypedAndDeletedByRightClick()
+        public void AVariableIsAddedRetypedAndDeletedByRightClick()
         {
             Choose("Invoices");
             var page = Page<SettingsVariables>();
@@ -413,7 +413,7 @@ namespace Telmevio.Tests.Admin
         }
 
         [Fact]
-        public void A9_AnUndefinedVariableIsRefusedAndKeepsTheUserOnThePage()
+        public void AnUndefinedVariableIsRefusedAndKeepsTheUserOnThePage()
         {
             Choose("Invoices");
             var page = Page<SettingsVariables>();
@@ -443,7 +443,7 @@ namespace Telmevio.Tests.Admin
         }
 
         [Fact]
-        public void A10_SchedulingRegistersTheConsoleForTheConfiguration()
+        public void SchedulingRegistersTheConsoleForTheConfiguration()
         {
             Choose("Invoices");
             using (Answer("OK"))

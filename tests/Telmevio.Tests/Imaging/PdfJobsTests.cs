@@ -10,7 +10,7 @@ using Xunit;
 namespace Telmevio.Tests.Imaging
 {
     /// <summary>
-    /// The PDF jobs of Telmevio.Imaging (I1, I2, I10, I11, I12, text in a region) on PDFs made here.
+    /// The PDF jobs of Telmevio.Imaging on PDFs made here.
     /// </summary>
     public class PdfJobsTests
     {

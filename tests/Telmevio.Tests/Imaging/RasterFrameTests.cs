@@ -11,7 +11,7 @@ using Xunit;
 namespace Telmevio.Tests.Imaging
 {
     /// <summary>
-    /// I13: the ResizeableFrame drawn over a PictureEdit, driven by real pointer input under Xvfb.
+    /// The ResizeableFrame drawn over a PictureEdit, driven by real pointer input under Xvfb.
     /// </summary>
     public class RasterFrameTests
     {

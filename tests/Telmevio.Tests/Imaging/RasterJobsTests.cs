@@ -15,7 +15,7 @@ using Xunit;
 namespace Telmevio.Tests.Imaging
 {
     /// <summary>
-    /// The raster and OCR jobs of Telmevio.Imaging (I3-I9) on images and PDFs made here.
+    /// The raster and OCR jobs of Telmevio.Imaging on images and PDFs made here.
     /// </summary>
     public class RasterJobsTests
     {

@@ -11,7 +11,7 @@ using Xunit;
 namespace Telmevio.Tests.Runner
 {
     /// <summary>
-    /// R14: MailProvider as a library, against the SMTP sink.
+    /// MailProvider as a library, against the SMTP sink.
     /// </summary>
     public class MailProviderTests : IClassFixture<RunnerServices>
     {
@@ -26,7 +26,7 @@ namespace Telmevio.Tests.Runner
         private MailProvider Provider() => new MailProvider { SmtpHost = "127.0.0.1", SmtpPort = _s.SmtpPort };
 
         [Fact]
-        public void R14_SendsHtmlWithAttachmentsUnderAliasNamesAndErrorReports()
+        public void SendsHtmlWithAttachmentsUnderAliasNamesAndErrorReports()
         {
             var provider = Provider();
             provider.Attachments.Add(new AttachmentFile { Path = _s.Pdf("Report 1"), AliasName = "Alias.pdf" });
@@ -48,7 +48,7 @@ namespace Telmevio.Tests.Runner
         }
 
         [Fact]
-        public void R14_StandardHostIsReachedOnPort587WithStartTls()
+        public void StandardHostIsReachedOnPort587WithStartTls()
         {
             // "::1%smtp.office365.com" names the local host and contains a standard host's name.
             var listener = new TcpListener(IPAddress.IPv6Loopback, 587);

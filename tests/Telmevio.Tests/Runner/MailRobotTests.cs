@@ -39,7 +39,7 @@ namespace Telmevio.Tests.Runner
         }
 
         [Fact]
-        public void R2_R5_MissingSettingsFileStopsWithAMessageAndHelpListsTheOptions()
+        public void MissingSettingsFileStopsWithAMessageAndHelpListsTheOptions()
         {
             var output = MailRobot("-help -keepOpen -settingsPath /no/such/settings.xml");
 
@@ -50,7 +50,7 @@ namespace Telmevio.Tests.Runner
         }
 
         [Fact]
-        public void R6_UnlicensedRunLogsTheErrorAndProcessesNothing()
+        public void UnlicensedRunLogsTheErrorAndProcessesNothing()
         {
             var cabinet = Guid.NewGuid();
             var dialog = Guid.NewGuid();

@@ -50,7 +50,7 @@ namespace Telmevio.Tests.Runner
         }
 
         [Fact]
-        public void R7_FoundDocumentIsMailedWithStaticSqlAndFieldValues()
+        public void FoundDocumentIsMailedWithStaticSqlAndFieldValues()
         {
             using (var sql = new SqlProvider(DatabaseType.MySql, Database.SqlProviderTests.MySqlConnection))
             {
@@ -62,12 +62,12 @@ namespace Telmevio.Tests.Runner
             var document = Doc("4711");
             document["CUSTOMER"] = "O'Hara";
             _s.Cabinet(_cabinet, _dialog, Fields, (document, pdf), (Doc("4712", "done"), _s.Pdf("Invoice 4712")));
-            var settings = _s.SettingsFile(_s.Configuration("R7", _cabinet, _dialog,
+            var settings = _s.SettingsFile(_s.Configuration("Invoices", _cabinet, _dialog,
                 Sql("Contact", "select contact from runner_customers where number = '{DW:CUSTOMER}'", "Sir or Madam"),
                 Sql("Customers", "select count(*) from runner_customers", "none"), Variable("BodyPlainText", "Dear {Contact} ({Customers}), {Signature}"),
                 Variable("CC", "office@example.com"), Variable("ReplyTo", "desk@example.com"), Variable("Signature", "customer {DW:CUSTOMER}")));
 
-            Run(settings, "R7");
+            Run(settings, "Invoices");
 
             var mail = Assert.Single(_s.Mails());
             Assert.Equal("c4711@example.com|office@example.com|desk@example.com|robot@example.com|Invoice 4711|Dear Anna Berg (1), customer O'Hara",
@@ -80,7 +80,7 @@ namespace Telmevio.Tests.Runner
         }
 
         [Fact]
-        public void R8_AppendixComesFromASecondSearchOrFromFiles()
+        public void AppendixComesFromASecondSearchOrFromFiles()
         {
             Documents("4711");
             var appendixCabinet = Guid.NewGuid();
@@ -103,16 +103,16 @@ namespace Telmevio.Tests.Runner
         }
 
         [Fact]
-        public void R9_DocumentAndAppendixAreMergedAndProtected()
+        public void DocumentAndAppendixAreMergedAndProtected()
         {
             Documents("4711");
             var appendixCabinet = Guid.NewGuid();
             _s.Cabinet(appendixCabinet, Guid.NewGuid(), Fields, (Doc("4711"), _s.Pdf("Terms")));
-            var settings = _s.SettingsFile(_s.Configuration("R9", _cabinet, _dialog,
+            var settings = _s.SettingsFile(_s.Configuration("Protected", _cabinet, _dialog,
                 Setting("AppendixFilesFromFileCabinet", true), Search("AppendixSearchCriteria", appendixCabinet, "NO", "{DW:NO}"),
                 Setting("MergeAttachments", true), Setting("ProtectPdfFiles", true), Setting("PasswordForPdfFiles", "{Pin}"), Variable("Pin", "{DW:PIN}")));
 
-            Run(settings, "R9");
+            Run(settings, "Protected");
 
             var attachment = Assert.Single(Assert.Single(_s.Mails()).Attachments);
             Assert.Equal("Invoice_4711.pdf", attachment.ContentDisposition.FileName);
@@ -121,15 +121,15 @@ namespace Telmevio.Tests.Runner
         }
 
         [Fact]
-        public void R10_SimulationMailsToTheTestRecipientWithinItsLimit()
+        public void SimulationMailsToTheTestRecipientWithinItsLimit()
         {
             Documents("1", "2", "3");
-            var settings = _s.SettingsFile(_s.Configuration("R10", _cabinet, _dialog,
+            var settings = _s.SettingsFile(_s.Configuration("Simulation", _cabinet, _dialog,
                 Setting("IsTestmode", true), Setting("TestmodeLimit", 2), Setting("TestmodeRecipient", "test@example.com"),
                 Setting("TestmodeSubjectPrefix", "[TEST] "), Setting("TestmodeBodyPrefix", "Simulation: "),
                 Variable("CC", "cc@example.com"), Variable("BCC", "bcc@example.com"), Update("STATUS", "sent")));
 
-            Run(settings, "R10");
+            Run(settings, "Simulation");
 
             var mails = _s.Mails();
             Assert.Equal(2, mails.Count);
@@ -140,7 +140,7 @@ namespace Telmevio.Tests.Runner
         }
 
         [Fact]
-        public void R11_FilesGoToTheFallbackFolderWhenNoMailIsSent()
+        public void FilesGoToTheFallbackFolderWhenNoMailIsSent()
         {
             Documents("4711");
             var fallback = Path.Combine(_s.Folder, "fallback", "{ConfigurationName}");
@@ -159,7 +159,7 @@ namespace Telmevio.Tests.Runner
         }
 
         [Fact]
-        public void R12_SendStatusIsWrittenBackToTheDocument()
+        public void SendStatusIsWrittenBackToTheDocument()
         {
             Documents("4711");
             var settings = _s.SettingsFile(
@@ -178,18 +178,18 @@ namespace Telmevio.Tests.Runner
         }
 
         [Fact]
-        public void R13_SendLimitEndsTheRun()
+        public void SendLimitEndsTheRun()
         {
             Documents("1", "2", "3");
-            var settings = _s.SettingsFile(_s.Configuration("R13", _cabinet, _dialog, Setting("SendLimit", 2)));
+            var settings = _s.SettingsFile(_s.Configuration("Limited", _cabinet, _dialog, Setting("SendLimit", 2)));
 
-            Run(settings, "R13");
+            Run(settings, "Limited");
 
             Assert.Equal(new[] { "Invoice 1", "Invoice 2" }, _s.Mails().Select(m => m.Subject));
         }
 
         [Fact]
-        public void R3_OnlyTheNamedActiveConfigurationRuns()
+        public void OnlyTheNamedActiveConfigurationRuns()
         {
             Documents("4711");
             var settings = _s.SettingsFile(
