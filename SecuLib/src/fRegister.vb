@@ -1,6 +1,5 @@
 Imports LogicNP.CryptoLicensing
 Imports System.Text
-Imports LogicNP
 
 ''' <summary>
 ''' Dialog for entering, checking, activating and deactivating the licence held in myLic. Every path

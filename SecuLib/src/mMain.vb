@@ -1,6 +1,5 @@
 Imports LogicNP.CryptoLicensing
 Imports System.Net
-Imports System.Windows.Forms
 
 Module mMain
   Friend isoLang As Byte = 1
